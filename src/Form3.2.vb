@@ -115,7 +115,7 @@ Partial Public Class Form3
         Dim numSteps As Integer = 0
         For getSum = 1 To form1.m
             If form1.model(getSum).ToUpper <> "NRM" Then
-                For p = 2 To form1.cate(getSum)
+                For p = 2 To CInt(form1.cate(getSum))
                     numSteps = numSteps + 1
                 Next
             End If
@@ -180,15 +180,15 @@ Partial Public Class Form3
                     gInt.DrawString(q - 1, Me.Font, Brushes.Black, startX - 7, startY - 7)
                 End If
             Next
-            gInt.DrawRectangle(Pens.Black, startX - 10, y1 + 5, 36, form1.cate(itemIndex) * 15 + 4)
+            gInt.DrawRectangle(Pens.Black, startX - 10, y1 + 5, 36, CInt(form1.cate(itemIndex)) * 15 + 4)
         End If
         If RadioButton2.Checked Then
             If form1.cate(itemIndex) > 2 Then
                 ' The IIF entry sits under the category box and uses pen cate + 1. That is the pen
                 ' the information branches use for their total curve, which is drawn last.
                 gInt.DrawString("    IIF", Me.Font, Brushes.Gray, startX - 10, y1 + 5 + form1.cate(itemIndex) * 15 + 4 + 5)
-                gInt.DrawLine(PenPRESET(form1.cate(itemIndex) + 1), startX - 8, y1 + 5 + form1.cate(itemIndex) * 15 + 4 + 22, startX + 23, y1 + 5 + form1.cate(itemIndex) * 15 + 4 + 22)
-                gInt.DrawRectangle(Pens.Gray, startX - 10, y1 + 5 + form1.cate(itemIndex) * 15 + 4 + 3, 36, 24)
+                gInt.DrawLine(PenPRESET(CInt(form1.cate(itemIndex)) + 1), startX - 8, y1 + 5 + CInt(form1.cate(itemIndex)) * 15 + 4 + 22, startX + 23, y1 + 5 + CInt(form1.cate(itemIndex)) * 15 + 4 + 22)
+                gInt.DrawRectangle(Pens.Gray, startX - 10, y1 + 5 + CInt(form1.cate(itemIndex)) * 15 + 4 + 3, 36, 24)
             End If
         End If
 
@@ -317,7 +317,7 @@ Partial Public Class Form3
                     Next
                     ' There is one curve per category. Category j - 1 is drawn with pen j so it
                     ' matches the legend.
-                    For j = 1 To form1.cate(itemIndex)
+                    For j = 1 To CInt(form1.cate(itemIndex))
                         i0 = -1
                         For x = lBound To uBound Step 0.1
                             i0 = i0 + 1
@@ -360,7 +360,7 @@ Partial Public Class Form3
                             pro(j, i0) = Cum_prob(j) / exponent_grm
                         Next
                     Next
-                    For j = 1 To form1.cate(itemIndex)
+                    For j = 1 To CInt(form1.cate(itemIndex))
                         i0 = -1
                         For x = lBound To uBound Step 0.1
                             i0 = i0 + 1
@@ -400,7 +400,7 @@ Partial Public Class Form3
                             pro(j, i0) = Cum_prob(j) / exponent_gpcm
                         Next
                     Next
-                    For j = 1 To form1.cate(itemIndex)
+                    For j = 1 To CInt(form1.cate(itemIndex))
                         i0 = -1
                         For x = lBound To uBound Step 0.1
                             i0 = i0 + 1
@@ -440,7 +440,7 @@ Partial Public Class Form3
                             pro(j, i0) = Cum_prob(j) / exponent_gpcm
                         Next
                     Next
-                    For j = 1 To form1.cate(itemIndex)
+                    For j = 1 To CInt(form1.cate(itemIndex))
                         i0 = -1
                         For x = lBound To uBound Step 0.1
                             i0 = i0 + 1
@@ -461,17 +461,17 @@ Partial Public Class Form3
                     For x = lBound To uBound Step 0.1
                         i0 = i0 + 1
                         form1.b(itemIndex, 0) = 0
-                        For j = 1 To form1.cate(itemIndex)
+                        For j = 1 To CInt(form1.cate(itemIndex))
                             ' Category j gets weight exp(b(j) + a(j)·x), and these weights are
                             ' normalised over categories 1..cate below.
                             resp(j, i0) = Math.Exp(form1.b(itemIndex, j) + form1.a(itemIndex, j) * x)
                             cumsum(i0) = cumsum(i0) + resp(j, i0)
                         Next
-                        For j = 1 To form1.cate(itemIndex)
+                        For j = 1 To CInt(form1.cate(itemIndex))
                             resp(j, i0) = resp(j, i0) / cumsum(i0)
                         Next
                     Next
-                    For j = 1 To form1.cate(itemIndex)
+                    For j = 1 To CInt(form1.cate(itemIndex))
                         i0 = -1
                         For x = lBound To uBound Step 0.1
                             i0 = i0 + 1
@@ -547,7 +547,7 @@ Partial Public Class Form3
                                 ' form as 1 / (1 + e^-z).
                                 cprob(cat) = Math.Pow(Math.Exp(1), form1.D * form1.a(m, 1) * (q - form1.b(m, cat))) / (1 + Math.Pow(Math.Exp(1), form1.D * form1.a(m, 1) * (q - form1.b(m, cat))))
                             Next
-                            For cat = 1 To form1.cate(m)
+                            For cat = 1 To CInt(form1.cate(m))
                                 If cat = form1.cate(m) Then
                                     ' The last category's probability is its cumulative value
                                     ' alone, weighted by score cat - 1.
@@ -573,7 +573,7 @@ Partial Public Class Form3
                                 exp(v) = Math.Exp(expSum(v))
                                 exponent = exponent + exp(v)
                             Next
-                            For v = 1 To form1.cate(m)
+                            For v = 1 To CInt(form1.cate(m))
                                 sumT(i0) = sumT(i0) + exp(v) / exponent * v
                             Next
                         End If
@@ -595,7 +595,7 @@ Partial Public Class Form3
                                 Cum_prob(v) = Math.Exp(prob(v))
                                 exponent_gpcm = exponent_gpcm + Cum_prob(v)
                             Next
-                            For v = 1 To form1.cate(m)
+                            For v = 1 To CInt(form1.cate(m))
                                 sumT(i0) = sumT(i0) + Cum_prob(v) / exponent_gpcm * v
                             Next
                         End If
@@ -616,7 +616,7 @@ Partial Public Class Form3
                                 Cum_prob(v) = Math.Exp(prob(v))
                                 exponent_gpcm = exponent_gpcm + Cum_prob(v)
                             Next
-                            For v = 1 To form1.cate(m)
+                            For v = 1 To CInt(form1.cate(m))
                                 sumT(i0) = sumT(i0) + Cum_prob(v) / exponent_gpcm * v
                             Next
                         End If
@@ -954,18 +954,18 @@ Partial Public Class Form3
                         ' CatSum accumulates across C and K, so it is cleared at every grid point.
                         Array.Clear(CatSum, 0, form1.cate(itemIndex) + 1)
                         Dim TI As Single = 0
-                        For C = 1 To form1.cate(itemIndex)
+                        For C = 1 To CInt(form1.cate(itemIndex))
                             resp(C, v1) = Math.Exp(form1.b(itemIndex, C) + form1.a(itemIndex, C) * x)
                             CAT_prob(v1) = CAT_prob(v1) + resp(C, v1)
                         Next
-                        For C = 1 To form1.cate(itemIndex)
+                        For C = 1 To CInt(form1.cate(itemIndex))
                             resp(C, v1) = resp(C, v1) / CAT_prob(v1)
                         Next
                         ' CatSum(C) = a_C·P_C·(1 − P_C) − Σ_{K≠C} a_K·P_C·P_K = P_C·(a_C − ā),
                         ' where ā = Σ a_K·P_K. Both product orders in the K ≤ 2 branches give the
                         ' same product.
-                        For C = 1 To form1.cate(itemIndex)
-                            For K = 1 To form1.cate(itemIndex)
+                        For C = 1 To CInt(form1.cate(itemIndex))
+                            For K = 1 To CInt(form1.cate(itemIndex))
                                 If C = K Then
                                     CatSum(C) = CatSum(C) + (form1.a(itemIndex, C) * resp(C, v1) * (1 - resp(C, v1)))
                                 ElseIf K <= 2 Then
@@ -979,7 +979,7 @@ Partial Public Class Form3
                                 End If
                             Next K
                         Next C
-                        For C = 1 To form1.cate(itemIndex)
+                        For C = 1 To CInt(form1.cate(itemIndex))
                             ' TI = Σ a_C·P_C·(a_C − ā), which is the variance of the slopes a_C
                             ' under the category probabilities. For example, slopes 0 and 1 at
                             ' probabilities 0.5 each give 0.25.
@@ -987,7 +987,7 @@ Partial Public Class Form3
                         Next C
                         prob(form1.cate(itemIndex) + 1, v1) = TI
                         If TI > maxI Then maxI = TI
-                        For pp = 1 To form1.cate(itemIndex)
+                        For pp = 1 To CInt(form1.cate(itemIndex))
                             prob(pp, v1) = TI * resp(pp, v1)
                         Next
                     Next
@@ -1055,7 +1055,7 @@ Partial Public Class Form3
                         If PW2(form1.cate(itemIndex), v1) > maxI Then maxI = PW2(form1.cate(itemIndex), v1)
                     Next
 
-                    For w = 0 To form1.cate(itemIndex) 'Loop through each curve
+                    For w = 0 To CInt(form1.cate(itemIndex)) 'Loop through each curve
                         ' curve was trimmed by an earlier ReDim Preserve. It is cleared so that no
                         ' point from the previous category survives.
                         Array.Clear(curve, 0, curve.Length)
@@ -1216,15 +1216,15 @@ Partial Public Class Form3
                             form1.b(m, 0) = 0
                             Array.Clear(CatSum, 0, form1.cate(m) + 1)
                             Dim TI As Single = 0
-                            For C = 1 To form1.cate(m)
+                            For C = 1 To CInt(form1.cate(m))
                                 resp(C, i0) = Math.Exp(form1.b(m, C) + form1.a(m, C) * x)
                                 CAT_prob(i0) = CAT_prob(i0) + resp(C, i0)
                             Next
-                            For C = 1 To form1.cate(m)
+                            For C = 1 To CInt(form1.cate(m))
                                 resp(C, i0) = resp(C, i0) / CAT_prob(i0)
                             Next
-                            For C = 1 To form1.cate(m)
-                                For K = 1 To form1.cate(m)
+                            For C = 1 To CInt(form1.cate(m))
+                                For K = 1 To CInt(form1.cate(m))
                                     If C = K Then
                                         CatSum(C) = CatSum(C) + (form1.a(m, C) * resp(C, i0) * (1 - resp(C, i0)))
                                     ElseIf K <= 2 Then
@@ -1238,7 +1238,7 @@ Partial Public Class Form3
                                     End If
                                 Next K
                             Next C
-                            For C = 1 To form1.cate(m)
+                            For C = 1 To CInt(form1.cate(m))
                                 TI = TI + CatSum(C) * form1.a(m, C)
                             Next C
                             sumI(i0) = sumI(i0) + TI

@@ -25,6 +25,7 @@ Partial Public Class Form3
     Dim itemIndex As Integer
     Dim uBound, lBound As Single
     Dim curveTop As Integer
+    Dim gridWidth As Integer
     Dim curveLeft As Integer
     Dim bottomSpace As Integer, rightSpace As Integer
     Dim D As Single

@@ -4,17 +4,17 @@ Imports System.IO
 Partial Public Class form1
     Inherits System.Windows.Forms.Form
 
-    Dim ErrorOn As Integer = 0, nDim As Integer = 1
+    Dim ErrorOn As Integer = 0
     Dim seed(2) As Double
     Dim freq(5, 39), CDF(5, 39) As Integer
-    Dim itemID(m), preItemID(m), examineeID(n) As String
-    Dim a(m, 10), c(m, 10), b(m, 10), non(m, 1000) As Single
+    Public itemID(m), preItemID(m), examineeID(n) As String
+    Public a(m, 10), c(m, 10), b(m, 10), non(m, 1000) As Single
     Dim stratum(m) As Integer
     Dim dif_a(m, 10), dif_c(m, 10), dif_b(m, 10) As Single
     Dim preA(m, 10), preC(m, 10), preB(m, 10) As Single
     Dim preModel(m), preCate(m), PreCont(m) As String
     Dim resp(m) As SByte
-    Dim model(m), cate(m), cont(m) As String
+    Public model(m), cate(m), cont(m) As String
     Dim dif_model(m), dif_cate(m) As String
     Dim contentScript(1, 1000) As Integer
     Dim contentPercent(1, 1000) As Single
@@ -28,7 +28,7 @@ Partial Public Class form1
     Dim prevItemUsage(m) As Integer
     Dim ipsize As Integer = 0
     Dim finalItemNum(n) As Integer
-    Dim numTerminationRules As Integer = 0, maxIteration As Integer = 0
+    Dim numTerminationRules As Integer = 0
     Dim targetExp As Single = 0
     Dim nDIFgroup As Integer = 0
 
@@ -741,6 +741,49 @@ Partial Public Class form1
 
     End Sub
 
+
+    ''' <summary>
+    ''' Reads a syntax file (.scs): one name=value a line, blank lines skipped. The names examinee,
+    ''' item, content and pretest load that data file through the program's own loaders; any other
+    ''' name is a control's Name: a TextBox takes the value as its Text, a CheckBox or RadioButton
+    ''' True or False. A relative path is taken from the syntax file's folder. An unknown name, a
+    ''' bad value or an unreadable file sets syntaxError.
+    ''' </summary>
+    Private Sub readinSyntax(ByVal scs As String)
+        Try
+            For Each syntaxLine As String In File.ReadAllLines(scs)
+                If syntaxLine.Trim = "" Then Continue For
+                Dim sep As Integer = syntaxLine.IndexOf("=")
+                Dim name As String = syntaxLine.Substring(0, sep).Trim
+                Dim value As String = syntaxLine.Substring(sep + 1).Trim
+                Dim dataFile As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(scs), value)
+                Select Case name.ToLower
+                    Case "examinee"
+                        readinability(dataFile)
+                        TextBox100.AppendText("[" & DateTime.Now & "] Examinee file, '" & dataFile & "' has been loaded." & vbNewLine)
+                    Case "item"
+                        readinitem(dataFile)
+                    Case "content"
+                        ReadinContentBalancing(dataFile)
+                    Case "pretest"
+                        ReadinPreitem(dataFile)
+                    Case Else
+                        Dim target As Control = Me.Controls.Find(name, True)(0)
+                        If TypeOf target Is TextBox Then
+                            target.Text = value
+                        ElseIf TypeOf target Is CheckBox Then
+                            CType(target, CheckBox).Checked = CBool(value)
+                        ElseIf TypeOf target Is RadioButton Then
+                            CType(target, RadioButton).Checked = CBool(value)
+                        Else
+                            syntaxError = True
+                        End If
+                End Select
+            Next
+        Catch ex As Exception
+            syntaxError = True
+        End Try
+    End Sub
 
     ''' <summary>
     ''' Keeps tabs and menu disabled until ProcessingModeOff.

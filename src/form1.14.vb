@@ -2,7 +2,6 @@ Imports System.IO
 Imports System.Drawing.Color
 Imports System.Drawing.Drawing2D
 Imports System.Drawing.Image
-Imports System.Drawing.SystemIcons
 Imports System.Drawing.Imaging.ImageFormat
 
 Partial Public Class form1

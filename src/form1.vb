@@ -16,7 +16,7 @@ Partial Public Class form1
     Public maxPDF As Integer
     Public preM As Integer
 
-    Public nDim As Integer
+    Public nDim As Integer = 1
 
     Private category As Integer
     Private rep As Integer
@@ -47,7 +47,6 @@ Partial Public Class form1
     Private filenames As String
     Private fullfilename As String
     Private filename As String
-    Private path As String
     Private batchfile As String
     Private extension As String
     Private ofilename As String
@@ -88,6 +87,13 @@ Partial Public Class form1
     Public initialThetaLower As Single
     Public initialThetaUpper As Single
     Public estimationMethod As Integer '**
+    ' The codes estimationMethod holds: 1 MLE, 11 MLE with fences, 2 MAP, 3 EAP.
+    Public Enum EST_METHOD
+        ML = 1
+        MLF = 11
+        MAP = 2
+        EAP = 3
+    End Enum
 
     ''' <summary>
     ''' Numeric fields in this block hold 0 until something sets them. An unset pSD, length or count
