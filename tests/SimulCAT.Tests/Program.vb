@@ -1,0 +1,28 @@
+Imports System.Reflection
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Reaches form1 the way the program does (its default instance) and calls its private jobs.
+''' </summary>
+Module Program
+    ''' <summary>A fresh form1 default instance, created and loaded as the program's start does.</summary>
+    Function NewMainForm() As SimulCAT.form1
+        SimulCAT.My.MyProject.Forms.form1 = Nothing
+        Dim f As SimulCAT.form1 = SimulCAT.My.MyProject.Forms.form1
+        f.Show()
+        Return f
+    End Function
+
+    ''' <summary>Calls a form's private method by name.</summary>
+    Function CallPrivate(target As Object, name As String, ParamArray args() As Object) As Object
+        Return target.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(target, args)
+    End Function
+
+    ''' <summary>A new empty folder for a test's files.</summary>
+    Function TempFolder() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "simulcat-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+End Module

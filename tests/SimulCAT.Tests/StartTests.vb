@@ -1,0 +1,10 @@
+Public Class StartTests
+    <Fact>
+    Sub MainWindowLoadsWithItsTabsAndMenus()
+        Dim f = NewMainForm()
+        Assert.True(f.Visible)
+        Assert.Equal(3, f.TabControl1.TabPages.Count)
+        Assert.Equal(1.702F, f.D)
+        Assert.Equal("Ready", f.ToolStripStatusLabel15.Text)
+    End Sub
+End Class
