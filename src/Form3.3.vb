@@ -6,8 +6,8 @@ Partial Public Class Form3
     Private tempPlot As Boolean
     Private originalModel As String
     Private originalCate As Integer
-    Private originalItemPar(,) As Single
-    Private originalNon() As Single
+    Private originalItemPar(3, 10) As Single
+    Private originalNon(1000) As Single
 
     ''' <summary>
     ''' Replots when focus leaves either box, once loading is complete.
@@ -308,6 +308,7 @@ Partial Public Class Form3
 
     Public Sub UnloadTempPar()
         Form1.model(itemIndex) = originalModel
+        Form1.cate(itemIndex) = originalCate
         If originalModel.ToUpper = "NON" Then
             Form1.model(itemIndex) = "NON"
             For i As Integer = 1 To Form1.cate(itemIndex)
@@ -368,6 +369,7 @@ Partial Public Class Form3
             plot()
         End If
         UpdateListbox()
+        Form1.parlines(itemIndex) = Form1.ItemBox.Items(itemIndex - 1)
     End Sub
 
 End Class

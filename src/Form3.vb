@@ -21,13 +21,13 @@ Partial Public Class Form3
     Friend WithEvents Button4 As System.Windows.Forms.Button
     Friend WithEvents CheckBox3 As System.Windows.Forms.CheckBox
 
-    Dim PenPRESET() As Pen
+    Dim PenPRESET(12) As Pen
     Dim itemIndex As Integer
     Dim uBound, lBound As Single
     Dim curveTop As Integer
     Dim gridWidth As Integer
-    Dim curveLeft As Integer
-    Dim bottomSpace As Integer, rightSpace As Integer
+    Dim curveLeft As Integer = 50
+    Dim bottomSpace As Integer = 40, rightSpace As Integer
     Dim D As Single
     Dim LocalMousePosition As Point
     Dim completeLoad As Boolean
@@ -125,6 +125,9 @@ Partial Public Class Form3
         ' Resize can fire before the pens exist, so plotting waits for this flag.
         completeLoad = False
 
+        ' The selection goes first: Mono's Items.Clear keeps the old index.
+        DomainUpDown1.SelectedIndex = -1
+        DomainUpDown1.Items.Clear()
         For id = 1 To form1.m
             DomainUpDown1.Items.Add(form1.itemID(id))
         Next

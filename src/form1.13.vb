@@ -18,7 +18,7 @@ Partial Public Class form1
     Dim dif_model(m), dif_cate(m) As String
     Dim contentScript(1, 1000) As Integer
     Dim contentPercent(1, 1000) As Single
-    Dim parlines(m), preParlines(preM) As Object
+    Public parlines(m), preParlines(preM) As Object
     Dim difabc(2, m), pValue(m), ptbs(m) As Single
     Dim x(n) As Integer
     Dim numberCorrectItem(m) As Integer

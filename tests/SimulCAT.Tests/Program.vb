@@ -1,4 +1,6 @@
 Imports System.Reflection
+Imports System.Linq
+Imports System.Collections.Generic
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -24,5 +26,30 @@ Module Program
         Dim dir As String = Path.Combine(Path.GetTempPath(), "simulcat-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         Return dir
+    End Function
+
+    ''' <summary>
+    ''' Runs a job that may show message boxes or other modal windows, closing each as it opens;
+    ''' returns the titles of what was shown.
+    ''' </summary>
+    Function Dismissing(job As Action) As List(Of String)
+        Dim shown As New List(Of String)
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each w As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                   If w.Modal Then
+                                       shown.Add(w.Text)
+                                       w.Close()
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            job()
+        Finally
+            t.Stop()
+            t.Dispose()
+        End Try
+        Return shown
     End Function
 End Module
