@@ -110,7 +110,7 @@ Partial Public Class form1
         Dim w As Integer = CInt(y.Substring(18, 5)) 'w is the dimensionality
         ' Items are 1-based, so index 0 of each item dimension is unused. b keeps 21 columns
         ' because column 0 holds the location and columns 1.. hold thresholds.
-        ReDim itemID(m), cate(m), a(m, 20), b(m, 20), c(m, 10), model(m), difabc(2, m)
+        ReDim itemID(m), cate(m), a(m, 20), b(m, 20), c(m, 10), model(m), difabc(2, m), cont(m)
         ItemBox.Items.Clear()
 
         'IMPORTANT NOTICE!
@@ -158,6 +158,7 @@ Partial Public Class form1
                 ' The item line has fixed columns: ID 0-7, categories 8-12, a 17-26, b 37-46, c
                 ' 57-66.
                 itemID(i) = y.Substring(0, 8)
+                cont(i) = 1
                 cate(i) = CInt(y.Substring(8, 5))
                 a(i, 1) = CSng(y.Substring(17, 10))
                 b(i, 1) = CSng(y.Substring(37, 10))

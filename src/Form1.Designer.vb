@@ -3299,7 +3299,7 @@ Partial Class form1
         '
         'FileToolStripMenuItem2
         '
-        Me.FileToolStripMenuItem2.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItem3, Me.ToolStripSeparator13, Me.ToolStripMenuItem4, Me.toolStripSeparator6, Me.ToolStripMenuItem8, Me.toolStripSeparator7, Me.ToolStripMenuItem9, Me.toolStripSeparator8, Me.ExitToolStripMenuItem})
+        Me.FileToolStripMenuItem2.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItem3, Me.ToolStripSeparator13, Me.ToolStripMenuItem4, Me.ToolStripMenuItem2, Me.toolStripSeparator6, Me.ToolStripMenuItem8, Me.toolStripSeparator7, Me.ToolStripMenuItem9, Me.toolStripSeparator8, Me.ExitToolStripMenuItem})
         Me.FileToolStripMenuItem2.Name = "FileToolStripMenuItem2"
         Me.FileToolStripMenuItem2.Size = New System.Drawing.Size(37, 20)
         Me.FileToolStripMenuItem2.Text = "&File"

@@ -110,6 +110,16 @@ Partial Public Class form1
         End If
     End Sub
 
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+        ' The run writes its main output (.SCA) under the chosen name.
+        SaveFileDialog1.FileName = ""
+        SaveFileDialog1.Filter = "SimulCAT Output Files (*.sca)|*.sca|All Files (*.*)|*.*"
+        If SaveFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK _
+                AndAlso SaveFileDialog1.FileName.Length > 0 Then
+            Me.TextBox4.Text = SaveFileDialog1.FileName
+        End If
+    End Sub
+
     Private Sub Button10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button10.Click
         OpenFileDialog11.FileName = ""
         OpenFileDialog11.Filter = "Item Usage Data File (tab-delimited) (*.scu)|*.scu|" & _

@@ -302,7 +302,7 @@ Partial Public Class form1
         ToolStripProgressBar3.Value = 0
         FileClose(11)
     End Sub
-    Private Sub ItemParameterDataToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs) Handles ToolStripMenuItem11.Click
+    Private Sub ItemParameterDataToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs) Handles ToolStripMenuItem11.Click, ItemToolStripMenuItem1.Click
         Dim result As DialogResult
         SaveFileDialog3.Filter = "WinGen extended item paramater files (*.wgix)|*.wgix|All Files (*.*)|*.*"
         result = SaveFileDialog3.ShowDialog()

@@ -1,4 +1,5 @@
 Public Class Form3Tests
+    Inherits WindowTest
     Private Shared Function PoolAndPlot(items As Integer) As SimulCAT.Form3
         Dim f = NewMainForm()
         f.TextBox_m.Text = CStr(items)

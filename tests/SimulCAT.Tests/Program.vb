@@ -29,16 +29,23 @@ Module Program
     End Function
 
     ''' <summary>
-    ''' Runs a job that may show message boxes or other modal windows, closing each as it opens;
-    ''' returns the titles of what was shown.
+    ''' Runs a job that may show message boxes or other modal windows. A file dialog takes the next
+    ''' of fileNames and is accepted; any other modal window is closed as it opens. Returns the
+    ''' titles of what was shown.
     ''' </summary>
-    Function Dismissing(job As Action) As List(Of String)
+    Function Dismissing(job As Action, ParamArray fileNames() As String) As List(Of String)
         Dim shown As New List(Of String)
+        Dim answers As New Queue(Of String)(fileNames)
         Dim t As New Timer With {.Interval = 100}
         AddHandler t.Tick, Sub()
                                For Each w As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                   If w.Modal Then
-                                       shown.Add(w.Text)
+                                   If Not w.Modal Then Continue For
+                                   shown.Add(w.Text)
+                                   Dim nameBox = w.Controls.OfType(Of ComboBox).FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+                                   If nameBox IsNot Nothing AndAlso answers.Count > 0 Then
+                                       nameBox.Text = answers.Dequeue()
+                                       w.Controls.OfType(Of Button).First(Function(b) b.Text = "Save" Or b.Text = "Open").PerformClick()
+                                   Else
                                        w.Close()
                                    End If
                                Next
@@ -53,3 +60,20 @@ Module Program
         Return shown
     End Function
 End Module
+
+''' <summary>
+''' Base of the tests that open windows: after each test its windows are disposed, so that none is
+''' left to Mono's finalizers at exit.
+''' </summary>
+Public MustInherit Class WindowTest
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each w As Form In Application.OpenForms.Cast(Of Form).ToList()
+            w.Dispose()
+        Next
+        SimulCAT.My.MyProject.Forms.Form2 = Nothing
+        SimulCAT.My.MyProject.Forms.Form3 = Nothing
+        SimulCAT.My.MyProject.Forms.form1 = Nothing
+    End Sub
+End Class

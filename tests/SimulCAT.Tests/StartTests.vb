@@ -1,4 +1,5 @@
 Public Class StartTests
+    Inherits WindowTest
     <Fact>
     Sub MainWindowLoadsWithItsTabsAndMenus()
         Dim f = NewMainForm()
