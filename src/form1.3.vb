@@ -199,6 +199,7 @@ Partial Public Class form1
 
             If range < 0 Then
                 MessageBox.Show("Check the minimum and maximum of the range", "Error")
+                Exit Sub
             End If
         End If
 

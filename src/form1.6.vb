@@ -166,7 +166,8 @@ Partial Public Class form1
                     If GRADINGwgix = True Then
                         cont(r) = CInt(lines(1))
                         a(r, 1) = 1
-                        b(r, 1) = CSng(lines(4))
+                        ' A saved pool lists 1PLM items in the 3PLM layout (a 1.000, b, c 0.000).
+                        b(r, 1) = CSng(If(lines(5) = "", lines(4), lines(5)))
                         c(r, 1) = 0
                     Else
                         cont(r) = 1
