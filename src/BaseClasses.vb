@@ -294,11 +294,14 @@ Public Class Item
             Case "PCM", "GPCM"
                 Dim sp As Single = 0
                 Dim suma1, suma2 As Single
+                ' GPCM keeps km-1 thresholds; a leading 0 takes the place of PCM's dummy first b,
+                ' which cancels.
+                Dim steps As List(Of Double) = If(model.ToUpper = "GPCM", New List(Of Double)({0.0}.Concat(b)), b)
                 ' The numerator is exp of the step sum through threshold k+1, and the denominator
                 ' adds the same term for every category 1..km. Only p(k) is filled.
                 For h = 1 To CInt(k_input + 1)
                     Dim a_ As Single = a(0)
-                    Dim dat_ As Single = (Dscale * a_ * (theta - b(h - 1)))
+                    Dim dat_ As Single = (Dscale * a_ * (theta - steps(h - 1)))
                     sp = sp + (dat_)
                 Next h
                 suma1 = CSng(Math.Exp(sp))
@@ -307,7 +310,7 @@ Public Class Item
                     sp = 0
                     For j = 1 To k
                         Dim a_ As Single = a(0)
-                        Dim dat_ As Single = (Dscale * a_ * (theta - b(j - 1)))
+                        Dim dat_ As Single = (Dscale * a_ * (theta - steps(j - 1)))
                         sp = sp + (dat_)
                     Next
                     suma2 = suma2 + Math.Exp(sp)

@@ -62,14 +62,14 @@ Public Class DorreNia
 
 
     ''' <summary>
-    ''' Average of the stored standard error of estimate for persons in the range.
+    ''' Average of the standard error at the true theta for persons in the range.
     ''' </summary>
     Shared Function CSEET(ByVal persons As List(Of Person), ByVal thetaDimension As Integer, lowerBound As Double, upperBound As Double)
 
         Dim deltaList As New List(Of Double)
         Dim selectedPersons = persons.Where(Function(p) p.theta(thetaDimension) >= lowerBound And p.theta(thetaDimension) < upperBound).ToList
         For Each person In selectedPersons
-            deltaList.Add(person.thetaEstSEE(thetaDimension))
+            deltaList.Add(person.trueThetaSEE(thetaDimension))
         Next
         Dim result = 0.0#
         For Each i In deltaList
