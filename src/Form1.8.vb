@@ -54,7 +54,7 @@ Partial Public Class form1
                     If (contentBalancingMethod = 1 Or cont(h) = currentContent) And itemAdministered(i, h) = False Then
 
 
-                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 Or retireCriterion <= prevItemUsage(h) + itemExp(h)) Then
+                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 And retireCriterion <= prevItemUsage(h) + itemExp(h)) Then
                         Else 'item not yet over-exposed
 
 
@@ -110,7 +110,7 @@ Partial Public Class form1
                 For h = 1 To m
                     If (contentBalancingMethod = 1 Or cont(h) = currentContent) And itemAdministered(i, h) = False And stratum(h) = currentStratum Then
 
-                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 Or retireCriterion <= prevItemUsage(h) + itemExp(h)) Then
+                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 And retireCriterion <= prevItemUsage(h) + itemExp(h)) Then
                         Else
 
                             Dim exposureAdj As Single = 1.0
@@ -149,7 +149,7 @@ Partial Public Class form1
 
                 For h = 1 To m
                     If (contentBalancingMethod = 1 Or cont(h) = currentContent) And itemAdministered(i, h) = False Then
-                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 Or retireCriterion <= prevItemUsage(h) + itemExp(h)) Then
+                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 And retireCriterion <= prevItemUsage(h) + itemExp(h)) Then
                         Else
                             Dim exposureAdj As Single = 1.0
                             If exposureControlMethod = 5 Then 'Sympson-Hetter method
@@ -180,7 +180,7 @@ Partial Public Class form1
                     If (contentBalancingMethod = 1 Or cont(k) = currentContent) And itemAdministered(i, k) = False Then
 
 
-                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 Or retireCriterion <= prevItemUsage(k) + itemExp(k)) Then
+                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 And retireCriterion <= prevItemUsage(k) + itemExp(k)) Then
                         Else
                             Dim exposureAdj As Single = 1.0
                             If exposureControlMethod = 5 Then 'Sympson-Hetter method
@@ -223,7 +223,7 @@ Partial Public Class form1
                 For k = 1 To m
                     If (contentBalancingMethod = 1 Or cont(k) = currentContent) And itemAdministered(i, k) = False Then
 
-                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 Or retireCriterion <= prevItemUsage(k) + itemExp(k)) Then
+                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 And retireCriterion <= prevItemUsage(k) + itemExp(k)) Then
                         Else
                             Dim exposureAdj As Single = 1.0
                             If exposureControlMethod = 5 Then 'Sympson-Hetter method
@@ -289,7 +289,7 @@ Partial Public Class form1
                     If (contentBalancingMethod = 1 Or cont(k) = currentContent) And itemAdministered(i, k) = False Then
 
 
-                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 Or retireCriterion <= prevItemUsage(k) + itemExp(k)) Then
+                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 And retireCriterion <= prevItemUsage(k) + itemExp(k)) Then
                         Else
                             Dim exposureAdj As Single = 1.0
                             If exposureControlMethod = 5 Then 'Sympson-Hetter method
@@ -340,7 +340,7 @@ Partial Public Class form1
                 For k = 1 To m
                     If (contentBalancingMethod = 1 Or cont(k) = currentContent) And itemAdministered(i, k) = False Then
 
-                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 Or retireCriterion <= prevItemUsage(k) + itemExp(k)) Then
+                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 And retireCriterion <= prevItemUsage(k) + itemExp(k)) Then
                         Else
                             Dim exposureAdj As Single = 1.0
                             If exposureControlMethod = 5 Then 'Sympson-Hetter method
@@ -387,7 +387,7 @@ Partial Public Class form1
                     If (contentBalancingMethod = 1 Or cont(k) = currentContent) And itemAdministered(i, k) = False Then
 
 
-                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 Or retireCriterion <= prevItemUsage(k) + itemExp(k)) Then
+                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 And retireCriterion <= prevItemUsage(k) + itemExp(k)) Then
                         Else 'item not yet over-exposed
                             Dim exposureAdj As Single = 1.0
                             If exposureControlMethod = 5 Then 'Sympson-Hetter method
@@ -439,7 +439,7 @@ Partial Public Class form1
                     If (contentBalancingMethod = 1 Or cont(k) = currentContent) And itemAdministered(i, k) = False Then
 
 
-                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 Or retireCriterion <= prevItemUsage(k) + itemExp(k)) Then
+                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 And retireCriterion <= prevItemUsage(k) + itemExp(k)) Then
                         Else
                             Dim exposureAdj As Single = 1.0
                             If exposureControlMethod = 5 Then 'Sympson-Hetter method
@@ -489,6 +489,27 @@ Partial Public Class form1
                     End If
                 Next
 
+            Case 10     'Fixed Sequence
+
+                ' Items go in pool order: an earlier item scores higher, so the first eligible
+                ' item is chosen.
+                For h = 1 To m
+                    If (contentBalancingMethod = 1 Or cont(h) = currentContent) And itemAdministered(i, h) = False Then
+
+                        If Me.CheckBox23.Checked = True And (retireCriterion <> 0 And retireCriterion <= prevItemUsage(h) + itemExp(h)) Then
+                        Else
+                            countMI = countMI + 1
+                            UI(1, countMI) = m - h + 1
+                            UI(0, countMI) = h
+
+                            If UI(1, countMI) > maxVal(1) Then
+                                maxVal(1) = UI(1, countMI)
+                                maxVal(0) = h
+                            End If
+                        End If
+                    End If
+                Next
+
         End Select
 
         'check to see there are eligible items. Otherwise, abort and post error message
@@ -510,9 +531,10 @@ Partial Public Class form1
             Case 1
                 'select one of the top items (selected randomly)
                 sortBestItems(UI)
-                ' After sorting, this picks a rank from 1 to numCandidates uniformly. A draw of 0
-                ' is mapped to 1 because Ceiling(0) would point at the unused column 0.
-                Dim y As Single = Rnd() * numCandidates
+                ' After sorting, this picks a rank from 1 to numCandidates (or to countMI, when
+                ' fewer items are eligible) uniformly. A draw of 0 is mapped to 1 because
+                ' Ceiling(0) would point at the unused column 0.
+                Dim y As Single = Rnd() * Math.Min(numCandidates, countMI)
                 If y = 0 Then y = 1
                 Dim rc As Integer = Math.Ceiling(y)
                 currentInfoValue = Round(UI(0, rc))

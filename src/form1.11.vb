@@ -319,8 +319,8 @@ Partial Public Class form1
                                     itemSeq = SelectItem(pid, ekc, currentContentArea, theta(pid, ekc - 1), eetable, ite, data, n_exam)
                                 End If
 
-                                ' Item 0 means nothing eligible remains; the whole run stops here.
-                                If itemSeq = 0 Then '' if no further items are available for selection
+                                ' -99999 means nothing eligible remains; the whole run stops here.
+                                If itemSeq = -99999 Then '' if no further items are available for selection
                                     Dim errMess As String
                                     errMess = "No eligible item available for " & examineeNum & "th examinee at " & ekc & "th item administration. SimulCAT stopped processing."
                                     MessageBox.Show(errMess)
@@ -358,11 +358,7 @@ Partial Public Class form1
                                     End If
                                 End If
 
-                                If n_exam = pid Then
-                                    currentThetaValue = ThetaGrid.Rows(pid - 1).Cells(1).Value
-                                Else
-                                    currentThetaValue = ThetaGrid.Rows(n_exam - itemAdm + pid - 1).Cells(1).Value
-                                End If
+                                currentThetaValue = ThetaGrid.Rows(examineeNum - 1).Cells(1).Value
 
                                 If use_particulardifgroup = False Then
                                     use_particulardifgroup = False
@@ -636,7 +632,7 @@ Partial Public Class form1
                     TextBox100.AppendText("[" & DateTime.Now & "] Day " & totalTimeSlots & ", time slot " & slotTime & " (" & n_exam & " out of " & n & ") administered." & vbCrLf)
                     Application.DoEvents()
 
-                    itp = itu
+                    itp = itu.Clone()
 
                     'output files
 
@@ -823,7 +819,7 @@ Partial Public Class form1
                         PrintLine(1, s)
                     Next
                 Next
-                ite = itu
+                ite = itu.Clone()
             End While
 
             ' One row per item: optional replication, item ID, usage count and retirement day (0

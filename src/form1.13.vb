@@ -49,6 +49,7 @@ Partial Public Class form1
         ReDim PAS_CMM(m, numInterval_CMM)
 
         Dim numPerInterval(numInterval_CMM) As Integer
+        Dim examineeInterval(n) As Integer
 
         For i As Integer = 1 To m
 
@@ -83,6 +84,7 @@ Partial Public Class form1
                 Next
 
                 numPerInterval(isTheta) += 1
+                examineeInterval(i) = isTheta
             Next
         End If
 
@@ -108,6 +110,7 @@ Partial Public Class form1
                     prevItemUsage(i) = CInt(temp_word(1))
 
                 Next
+                FileClose(31)
                 TextBox100.AppendText("[" & DateTime.Now & "] previous item usage information from, '" & TextBox17.Text & "' has been loaded." & vbCrLf)
 
             Catch ex As Exception
@@ -269,10 +272,10 @@ Partial Public Class form1
 
                                 End If
 
-                                ' Zero means SelectItem found no eligible item. The whole run
+                                ' -99999 means SelectItem found no eligible item. The whole run
                                 ' stops here, including any remaining iterations, and no parameter
                                 ' file is written for this iteration.
-                                If itembank_presented = 0 Then
+                                If itembank_presented = -99999 Then
 
                                     Dim message As String = "No eligible item available for " & irtid & "th examinee" _
                                                             & " at " & q & "th item administration. SimulCAT stopped processing."
@@ -310,13 +313,12 @@ Partial Public Class form1
                                     If nDIFgroup >= irtid Then do_Est = True
                                 End If
 
-                                If nSubtotal = t2 Then
-                                    ' The true theta from ThetaGrid column 1 drives the simulated
-                                    ' response.
-                                    pastTheta = ThetaGrid.Rows(t2 - 1).Cells(1).Value
-                                Else
-                                    pastTheta = ThetaGrid.Rows(nSubtotal - examineePerSlot + t2 - 1).Cells(1).Value
-                                End If
+                                ' The true theta from ThetaGrid column 1 drives the simulated
+                                ' response.
+                                pastTheta = ThetaGrid.Rows(irtid - 1).Cells(1).Value
+                                ' CMM counts the administration in the interval of the examinee's
+                                ' true theta, as numPerInterval counts the examinees.
+                                If exposureControlMethod = 4 Then areaExam(itembank_presented, examineeInterval(irtid)) += 1
 
                                 If do_Est = False Then do_Est = False
 
@@ -490,7 +492,7 @@ Partial Public Class form1
                                     If lastItemIndicator(t2) = q And CheckBox43.Checked = True Then
 
                                         '###########  MLE  ##############
-                                        p_theta = MLE(uptodateresp, t2, q, uptodatethetaintP(t2, 0))
+                                        p_theta = MLE(uptodateresp, t2, q, uptodatethetaintP(t2, 0))(0)
                                         uptodatethetaintP(t2, q) = p_theta
 
                                         If CheckBox41.Checked = True Then
@@ -528,14 +530,14 @@ Partial Public Class form1
                     ' This runs once per time slot, after every examinee in the slot has finished,
                     ' so the usage counts handed to SelectItem under RadioButton27 are those at
                     ' the end of the previous slot.
-                    countItemUsage_Intentional = countItemUsage
+                    countItemUsage_Intentional = countItemUsage.Clone()
 
                 Next t
 
 
                 ' This runs once per pass of the While loop, after all its slots, so the counts
                 ' used under RadioButton28 are those at the end of the previous day.
-                countExceed = countItemUsage
+                countExceed = countItemUsage.Clone()
 
                 ToolStripProgressBar3.Maximum = n
                 ToolStripProgressBar3.Value = nSubtotal
