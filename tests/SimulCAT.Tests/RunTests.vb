@@ -9,7 +9,7 @@ Public Class RunTests
 
     ''' <summary>Item usage counts from the .SCU file, by item number.</summary>
     Private Shared Function Usage(f As SimulCAT.form1) As Integer()
-        Return Output(f, "SCU").Select(Function(l) CInt(l.Split(vbTab)(1))).ToArray()
+        Return Output(f, ".SCU").Select(Function(l) CInt(l.Split(vbTab)(1))).ToArray()
     End Function
 
     ''' <summary>The items each examinee took, from the response strings (CheckBox91).</summary>
@@ -64,7 +64,7 @@ Public Class RunTests
         Assert.Empty(Run(f))
         Assert.Equal(20, Rows(f).Length)
         Assert.True(Usage(f).Max() <= 4)
-        Assert.Contains(Output(f, "SCU"), Function(l) l.Split(vbTab)(2) <> "0")
+        Assert.Contains(Output(f, ".SCU"), Function(l) l.Split(vbTab)(2) <> "0")
     End Sub
 
     <Fact>
@@ -153,5 +153,126 @@ Public Class RunTests
         Assert.True(f.RadioButton33.Checked)
         Assert.Empty(Run(f))
         Assert.All(ItemsTaken(f), Sub(taken) Assert.Equal(3, taken.Count(Function(i) f.cont(i) = "1")))
+    End Sub
+    <Fact>
+    Sub EachResponseComesFromTheExamineesOwnTheta()
+        Dim f = FixedLengthRun(8, 30, 4)
+        Dim wge = Path.Combine(TempFolder(), "extremes.wge")
+        File.WriteAllLines(wge, Enumerable.Range(1, 8).Select(Function(i) i & vbTab & If(i <= 3 Or i >= 7, "6.000", "-6.000")))
+        CallPrivate(f, "readinability", wge)
+        For i = 1 To 30 : f.a(i, 1) = 2 : f.b(i, 1) = 0 : f.c(i, 1) = 0 : Next
+        f.TextBox61.Text = "3" : f.TextBox62.Text = "2"
+        f.CheckBox91.Checked = True
+        Assert.Empty(Run(f))
+        Dim thetas = File.ReadAllLines(wge).Select(Function(l) l.Split(vbTab)(1)).ToArray()
+        For Each r In Rows(f)
+            Assert.Equal(thetas(CInt(r(2)) - 1), r(3).Trim())
+            Assert.Equal(If(r(3).Trim() = "6.000", "1111", "0000"), r(7))
+        Next
+    End Sub
+
+    <Fact>
+    Sub UsageUpdateModesKeepTheirOwnSnapshots()
+        ' Everyone starts at theta 0 and takes one item, so all want the same best item; it retires
+        ' at 2 uses as soon as the usage that the mode updates says so.
+        Dim f = FixedLengthRun(16, 30, 1)
+        f.RadioButton41.Checked = True : f.TextBox40.Text = "0"
+        f.CheckBox23.Checked = True : f.TextBox21.Text = "2"
+        f.TextBox61.Text = "4" : f.TextBox62.Text = "2"
+        For Each setting In {(f.RadioButton26, {2, 2, 2, 2, 2, 2, 2, 2}), (f.RadioButton27, {4, 4, 4, 4}), (f.RadioButton28, {8, 8})}
+            setting.Item1.Checked = True
+            Assert.Empty(Run(f))
+            Assert.Equal(setting.Item2, Usage(f).Where(Function(u) u > 0))
+        Next
+    End Sub
+
+    <Fact>
+    Sub ErrorStatisticsGiveTheErrorAtTheTrueTheta()
+        Dim f = FixedLengthRun(30, 60, 8)
+        f.CheckBox95.Checked = True : f.CheckBox99.Checked = True : f.CheckBox96.Checked = True
+        Assert.Empty(Run(f))
+        Dim results = Rows(f)
+        Dim maxTheta = results.Max(Function(r) CDbl(r(3)))
+        Dim trueSee = results.Where(Function(r) CDbl(r(3)) < maxTheta).Average(Function(r) CDbl(r(8).Split(","c).Last()))
+        Dim line = Output(f, "_ErrStats.txt").First(Function(l) l.StartsWith("SEE(true)"))
+        Assert.InRange(CDbl(line.Split("="c)(1)), trueSee - 0.001, trueSee + 0.001)
+        Assert.Equal(30, Output(f, ".DAT").Length)
+        Assert.Contains(Output(f, ".LOG"), Function(l) l.Contains("Full response maxtrix for replication 1 has been saved"))
+    End Sub
+    <Fact>
+    Sub ReplicationsWithASeedRepeatThemselves()
+        Dim f = FixedLengthRun(10, 40, 5)
+        f.CheckBox3.Checked = True : f.TextBox3.Text = "2"
+        Assert.Empty(Run(f))
+        Dim first = File.ReadAllText(f.TextBox4.Text)
+        Assert.Equal(20, Rows(f).Length)
+        Assert.Equal({"1", "2"}, Rows(f).Select(Function(r) r(0)).Distinct())
+        Assert.Empty(Run(f))
+        Assert.Equal(first, File.ReadAllText(f.TextBox4.Text))
+    End Sub
+
+    <Fact>
+    Sub EveryEstimatorRuns()
+        Dim f = FixedLengthRun(10, 40, 6)
+        For Each method In {f.RadioButton43, f.RadioButton46, f.RadioButton44, f.RadioButton45}
+            method.Checked = True
+            Assert.Empty(Run(f))
+            Assert.Equal(10, Rows(f).Length)
+            Assert.All(Rows(f), Sub(r) Assert.InRange(CDbl(r(5)), -10.0, 10.0))
+        Next
+    End Sub
+
+    <Fact>
+    Sub InitialThetaFixedRandomOrFromAFile()
+        Dim f = FixedLengthRun(6, 30, 3)
+        f.CheckBox92.Checked = True
+        Dim wge = Path.Combine(TempFolder(), "start.wge")
+        File.WriteAllLines(wge, Enumerable.Range(1, 6).Select(Function(i) i & vbTab & "-1.5"))
+        f.TextBox49.Text = wge
+        For Each setting In {(f.RadioButton41, "0.500"), (f.RadioButton42, Nothing), (f.RadioButton47, "-1.500")}
+            setting.Item1.Checked = True
+            f.TextBox40.Text = "0.5"
+            Assert.Empty(Run(f))
+            Dim starts = Rows(f).Select(Function(r) r(8).Split(","c)(0).Trim()).ToList()
+            If setting.Item2 Is Nothing Then
+                Assert.All(starts, Sub(t) Assert.InRange(CDbl(t), -0.5, 0.5))
+            Else
+                Assert.All(starts, Sub(t) Assert.Equal(setting.Item2, t))
+            End If
+        Next
+    End Sub
+
+    <Fact>
+    Sub ItemReviewOptionsRun()
+        Dim f = FixedLengthRun(8, 40, 6)
+        f.TextBox11.Text = "2"
+        For Each review In {f.RadioButton82, f.RadioButton83, f.RadioButton84}
+            review.Checked = True
+            Assert.Empty(Run(f))
+            Assert.Equal(8, Rows(f).Length)
+        Next
+    End Sub
+
+    <Fact>
+    Sub PretestItemsAreAdministeredAndSaved()
+        Dim f = FixedLengthRun(8, 40, 5)
+        Dim pretest = Path.Combine(TempFolder(), "pretest.wgix")
+        File.WriteAllLines(pretest, Enumerable.Range(1, 4).Select(Function(i) i & vbTab & "1" & vbTab & "3PLM" & vbTab & "2" & vbTab & "1.0" & vbTab & (i / 2 - 1) & vbTab & "0.2"))
+        CallPrivate(f, "ReadinPreitem", pretest)
+        f.RadioButton2.Checked = True : f.TextBox12.Text = "2"
+        Assert.Empty(Run(f))
+        Assert.Equal(8, Output(f, ".SCP").Count(Function(l) l <> ""))
+    End Sub
+
+    <Fact>
+    Sub DifItemsAnswerInsteadOfThePool()
+        Dim f = FixedLengthRun(8, 20, 4)
+        f.CheckBox91.Checked = True
+        Dim dif = Path.Combine(TempFolder(), "dif.wgix")
+        File.WriteAllLines(dif, Enumerable.Range(1, 20).Select(Function(i) i & vbTab & "1" & vbTab & "3PLM" & vbTab & "2" & vbTab & "1.0" & vbTab & "-20" & vbTab & "0"))
+        f.CheckBox4.Checked = True : f.TextBox16.Text = dif
+        Assert.Empty(Run(f))
+        Assert.Contains("DIF/drift item data file", f.TextBox100.Text)
+        Assert.All(Rows(f), Sub(r) Assert.Equal("1111", r(7)))
     End Sub
 End Class

@@ -5,6 +5,7 @@
 Module Runs
     Function NewRun(examinees As Integer, items As Integer) As SimulCAT.form1
         Dim f = NewMainForm()
+        Rnd(-1) : Randomize(1)
         f.TextBox_n.Text = CStr(examinees)
         f.RadioButton6.Checked = True : f.TextBox9.Text = "0" : f.TextBox8.Text = "1"
         f.GenTheta()
@@ -23,8 +24,8 @@ Module Runs
         Return Dismissing(Sub() CallPrivate(f, "MainRun"))
     End Function
 
-    ''' <summary>The lines of an output file beside the main one, by extension.</summary>
-    Function Output(f As SimulCAT.form1, extension As String) As String()
-        Return File.ReadAllLines(Path.ChangeExtension(f.TextBox4.Text, extension))
+    ''' <summary>The lines of an output file beside the main one: its name with this ending.</summary>
+    Function Output(f As SimulCAT.form1, ending As String) As String()
+        Return File.ReadAllLines(Path.ChangeExtension(f.TextBox4.Text, Nothing) & ending)
     End Function
 End Module
