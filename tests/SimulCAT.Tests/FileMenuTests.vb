@@ -53,4 +53,57 @@ Public Class FileMenuTests
         Assert.Empty(Run(f))
         Assert.Equal(5, File.ReadAllLines(f.TextBox4.Text).Count(Function(l) l <> ""))
     End Sub
+    ''' <summary>A folder with an examinee file, a pool and a syntax file naming them and the output.</summary>
+    Private Shared Function SyntaxFolder(output As String, ParamArray options() As String) As String
+        Dim folder = TempFolder()
+        Dim source = NewRun(12, 60)
+        Dismissing(Sub() source.ToolStripMenuItem10.PerformClick(), Path.Combine(folder, "people.wge"))
+        Dismissing(Sub() source.ToolStripMenuItem11.PerformClick(), Path.Combine(folder, "pool.wgix"))
+        File.WriteAllLines(Path.Combine(folder, output & ".scs"),
+            {"examinee=people.wge", "item=pool.wgix", "TextBox4=" & Path.Combine(folder, output & ".SCA")}.Concat(options))
+        Return folder
+    End Function
+
+    <Fact>
+    Sub OpenSyntaxSetsTheOptionsAndLoadsTheData()
+        Dim folder = SyntaxFolder("map", "RadioButton44=True", "RadioButton52=True", "CheckBox53=True", "TextBox54=0.45",
+                                  "CheckBox52=True", "TextBox53=25", "", "RadioButton21=True", "TextBox211=3")
+        Dim f = NewMainForm()
+        Assert.Equal({"Open"}, Dismissing(Sub() f.ToolStripMenuItem7.PerformClick(), Path.Combine(folder, "map.scs")))
+        Assert.False(f.syntaxError)
+        Assert.True(f.RadioButton44.Checked And f.RadioButton52.Checked And f.RadioButton21.Checked)
+        Assert.Equal("0.45", f.TextBox54.Text)
+        Assert.Equal(12, f.n)
+        Assert.Equal(60, f.m)
+        Assert.Contains("Examinee file, '" & Path.Combine(folder, "people.wge"), f.TextBox100.Text)
+        Assert.Contains("60 items were loaded", f.TextBox100.Text)
+        Assert.Contains("Syntax file, '" & Path.Combine(folder, "map.scs") & "'  has been loaded", f.TextBox100.Text)
+        f.TabControl1.SelectedIndex = 2
+        Assert.Empty(Dismissing(Sub() f.Button1.PerformClick()))
+        Assert.Equal(12, File.ReadAllLines(Path.Combine(folder, "map.SCA")).Count(Function(l) l <> ""))
+    End Sub
+
+    <Fact>
+    Sub CueFileRunsEachSyntaxFile()
+        Dim folder = SyntaxFolder("first", "TextBox51=4")
+        File.Copy(Path.Combine(folder, "first.scs"), Path.Combine(folder, "second.scs"))
+        File.AppendAllLines(Path.Combine(folder, "second.scs"), {"TextBox4=" & Path.Combine(folder, "second.SCA"), "RadioButton45=True"})
+        File.WriteAllLines(Path.Combine(folder, "both.cue"), {"first.scs", "second.scs"})
+        Dim f = NewMainForm()
+        Assert.Empty(Dismissing(Sub() f.ToolStripMenuItem8.PerformClick(), Path.Combine(folder, "both.cue")).Skip(1))
+        For Each name In {"first.SCA", "second.SCA"}
+            Assert.All(File.ReadAllLines(Path.Combine(folder, name)).Where(Function(l) l <> ""), Sub(l) Assert.Equal("4", l.Split(vbTab)(4)))
+        Next
+        Assert.Equal("Run Simulation", f.Button1.Text)
+    End Sub
+
+    <Fact>
+    Sub SyntaxWithAnUnknownNameIsReportedAsAbnormal()
+        Dim folder = SyntaxFolder("bad", "NoSuchControl=1")
+        Dim f = NewMainForm()
+        Dim shown = Dismissing(Sub() f.ToolStripMenuItem7.PerformClick(), Path.Combine(folder, "bad.scs"))
+        Assert.Equal({"Open", "SimulCAT"}, shown)
+        Assert.True(f.syntaxError)
+        Assert.Contains("abnormalities in the syntax file", f.TextBox100.Text)
+    End Sub
 End Class
