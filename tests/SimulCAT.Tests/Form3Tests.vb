@@ -1,12 +1,7 @@
 Public Class Form3Tests
     Inherits WindowTest
     Private Shared Function PoolAndPlot(items As Integer) As SimulCAT.Form3
-        Dim f = NewMainForm()
-        f.TextBox_m.Text = CStr(items)
-        f.ComboBox2.Text = "Uniform" : f.TextBox1.Text = "0.5" : f.TextBox5.Text = "1.5"
-        f.ComboBox4.Text = "Normal" : f.TextBox10.Text = "0" : f.TextBox2.Text = "1"
-        f.ComboBox5.Text = "Uniform" : f.TextBox7.Text = "0" : f.TextBox6.Text = "0.25"
-        f.RedButton()
+        NewRun(1, items)
         SimulCAT.My.MyProject.Forms.Form3 = Nothing
         Dim plot = SimulCAT.My.MyProject.Forms.Form3
         plot.Show()
