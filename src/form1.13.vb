@@ -752,23 +752,24 @@ Partial Public Class form1
     ''' bad value or an unreadable file sets syntaxError.
     ''' </summary>
     Private Sub readinSyntax(ByVal scs As String)
+        Dim folder As String = System.IO.Path.GetDirectoryName(scs)
         Try
             For Each syntaxLine As String In File.ReadAllLines(scs)
                 If syntaxLine.Trim = "" Then Continue For
                 Dim sep As Integer = syntaxLine.IndexOf("=")
                 Dim name As String = syntaxLine.Substring(0, sep).Trim
                 Dim value As String = syntaxLine.Substring(sep + 1).Trim
-                Dim dataFile As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(scs), value)
                 Select Case name.ToLower
                     Case "examinee"
-                        readinability(dataFile)
-                        TextBox100.AppendText("[" & DateTime.Now & "] Examinee file, '" & dataFile & "' has been loaded." & vbNewLine)
+                        Dim wge As String = System.IO.Path.Combine(folder, value)
+                        readinability(wge)
+                        TextBox100.AppendText("[" & DateTime.Now & "] Examinee file, '" & wge & "' has been loaded." & vbNewLine)
                     Case "item"
-                        readinitem(dataFile)
+                        readinitem(System.IO.Path.Combine(folder, value))
                     Case "content"
-                        ReadinContentBalancing(dataFile)
+                        ReadinContentBalancing(System.IO.Path.Combine(folder, value))
                     Case "pretest"
-                        ReadinPreitem(dataFile)
+                        ReadinPreitem(System.IO.Path.Combine(folder, value))
                     Case Else
                         Dim target As Control = Me.Controls.Find(name, True)(0)
                         If TypeOf target Is TextBox Then
