@@ -44,7 +44,10 @@ Public Class FileMenuTests
         Assert.Equal(-0.1F, f.b(4, 1), 4)
         Assert.All(f.cont.Skip(1), Sub(c) Assert.Equal("1", c))
 
-        f.m = 3
+        Dim dichotomous = Path.ChangeExtension(par, "3pl.par")
+        File.WriteAllLines(dichotomous, File.ReadAllLines(par).Take(10).Select(Function(l, i) If(i = 2, "            1    3    1", If(i = 3, "    3", l))))
+        Dismissing(Sub() f.ToolStripMenuItem2.PerformClick(), dichotomous)
+        Assert.Equal(3, f.ItemBox.Items.Count)
         Dim plot = SimulCAT.My.MyProject.Forms.Form3
         plot.Show()
         Assert.Equal(3, plot.DomainUpDown1.Items.Count)

@@ -22,6 +22,9 @@ Public Class Form3Tests
         Assert.NotSame(img, plot.PictureBox1.Image)
         CallPrivate(plot, "Form3_Load", plot, EventArgs.Empty)
         Assert.Equal(5, plot.DomainUpDown1.Items.Count)
+        Dim jpg = Path.Combine(TempFolder(), "plot.jpg")
+        Dismissing(Sub() plot.Button1.PerformClick(), jpg)
+        Assert.Equal(&HFF, File.ReadAllBytes(jpg)(0))
     End Sub
 
     <Fact>
