@@ -28,9 +28,14 @@ Public Class RunTests
         Dim f = FixedLengthRun(12, 60, 6)
         For Each method In {f.RadioButton11, f.RadioButton13, f.RadioButton14, f.RadioButton15, f.RadioButton16, f.RadioButton17, f.RadioButton18, f.RadioButton19, f.RadioButton191, f.RadioButton151}
             method.Checked = True
+            f.RadioButton51.Checked = True
             Assert.Empty(Run(f))
             Assert.Equal(12, Rows(f).Length)
             Assert.All(Rows(f), Sub(r) Assert.Equal("6", r(4)))
+            f.RadioButton52.Checked = True
+            f.CheckBox52.Checked = True : f.TextBox53.Text = "15" : f.TextBox57.Text = "15"
+            Assert.Empty(Run(f))
+            Assert.All(Rows(f), Sub(r) Assert.True(CDbl(r(6)) <= 0.35 Or r(4) = "15"))
         Next
     End Sub
 
