@@ -242,6 +242,7 @@ Partial Public Class form1
             ItemBox.Items.Add(parlines(r))
         Next
         FileClose(71)
+        ComputeItemSummary()
 
     End Sub
     'assume wgd is not a new format, it still follow the same format because the structure of item analysis is the same

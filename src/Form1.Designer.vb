@@ -2789,7 +2789,7 @@ Partial Class form1
         '
         'FileToolStripMenuItem1
         '
-        Me.FileToolStripMenuItem1.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.NewToolStripMenuItem1, Me.OpenToolStripMenuItem1, Me.ToolStripMenuItem1, Me.ToolStripMenuItem2, Me.toolStripSeparator, Me.SaveToolStripMenuItem1, Me.toolStripSeparator5, Me.ExitToolStripMenuItem1})
+        Me.FileToolStripMenuItem1.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.NewToolStripMenuItem1, Me.OpenToolStripMenuItem1, Me.ToolStripMenuItem1, Me.toolStripSeparator, Me.SaveToolStripMenuItem1, Me.toolStripSeparator5, Me.ExitToolStripMenuItem1})
         Me.FileToolStripMenuItem1.Name = "FileToolStripMenuItem1"
         Me.FileToolStripMenuItem1.Size = New System.Drawing.Size(35, 20)
         Me.FileToolStripMenuItem1.Text = "&File"

@@ -44,7 +44,7 @@ Public Class TestForm
     End Function
 
     Public Function InformationFunction(theta As Single)
-        Dim f = _itemlist.Sum(Function(i As Item) i.IIF(theta))
+        Dim f = _itemlist.Sum(Function(i As Item) CDbl(i.IIF(theta)))
         Return f
     End Function
 
@@ -53,7 +53,7 @@ Public Class TestForm
     ''' gives infinity.
     ''' </summary>
     Public Function SEE(theta As Single)
-        Dim det = _itemlist.Sum(Function(i As Item) i.IIF(theta))
+        Dim det = _itemlist.Sum(Function(i As Item) CDbl(i.IIF(theta)))
         Dim seValue As Single = 1 / Math.Sqrt(det)
         Return seValue
     End Function

@@ -85,6 +85,10 @@ Partial Public Class form1
                 getVariableError = True
                 MessageBox.Show("Errors occured during loading the previous item usage data. Process aborted.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 TextBox100.AppendText("[" & DateTime.Now & "] Errors occured during loading the previous item usage data. Process aborted." & vbCrLf)
+                FileClose(1)
+                FileClose(2)
+                FileClose(31)
+                ProcessingModeOff()
                 Exit Sub
             End Try
         End If
@@ -327,16 +331,18 @@ Partial Public Class form1
                                     TextBox100.AppendText("[" & DateTime.Now & "] No eligible item available for " & examineeNum & "th examinee at " & ekc & "th item administration. SimulCAT stopped processing.No items available in the content area " & currentContentArea & "." & vbCrLf)
                                     FileClose(1)
                                     FileClose(2)
+                                    FileClose(100)
+                                    FileClose(8)
                                     ProcessingModeOff()
                                     Exit Sub
                                 End If
 
                                 eetable(pid, itemSeq) = True
                                 itu(itemSeq) += 1
-                                ' A retireCriterion of 0 turns retirement off. When usage reaches
-                                ' the criterion, itr gets the current day; items never reaching it
-                                ' keep 0.
-                                If retireCriterion <> 0 And retireCriterion <= itu(itemSeq) Then
+                                ' A retireCriterion of 0 turns retirement off. When previous plus
+                                ' current usage reaches the criterion, itr gets the current day;
+                                ' items never reaching it keep 0.
+                                If retireCriterion <> 0 And retireCriterion <= prevItemUsage(itemSeq) + itu(itemSeq) Then
                                     'retire the item
                                     itr(itemSeq) = totalTimeSlots
                                 End If
@@ -846,10 +852,10 @@ Partial Public Class form1
                 Dim minTheta, maxTheta As Object
                 minTheta = (From p In ieKLG Select (p.theta.Item(0))).Min
                 maxTheta = (From p In ieKLG Select (p.theta.Item(0))).Max
-                Dim cbias_ As Double = DorreNia.CBIAS(ieKLG, 0, minTheta, maxTheta)
-                Dim crmse_ As Double = DorreNia.CRMSE(ieKLG, 0, minTheta, maxTheta)
-                Dim cmae_ As Double = DorreNia.CMAE(ieKLG, 0, minTheta, maxTheta)
-                Dim cSEET_ As Double = DorreNia.CSEET(ieKLG, 0, minTheta, maxTheta)
+                Dim cbias_ As Double = DorreNia.CBIAS(ieKLG, 0, minTheta, Double.PositiveInfinity)
+                Dim crmse_ As Double = DorreNia.CRMSE(ieKLG, 0, minTheta, Double.PositiveInfinity)
+                Dim cmae_ As Double = DorreNia.CMAE(ieKLG, 0, minTheta, Double.PositiveInfinity)
+                Dim cSEET_ As Double = DorreNia.CSEET(ieKLG, 0, minTheta, Double.PositiveInfinity)
                 PrintLine(3, "N         = " & ieKLG.Count)
                 PrintLine(3, "BIAS      = " & Format(cbias_, "0.00000"))
                 PrintLine(3, "RMSE      = " & Format(crmse_, "0.00000"))

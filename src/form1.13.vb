@@ -297,8 +297,8 @@ Partial Public Class form1
                                 countItemUsage(itembank_presented) += 1
                                 ' A retireCriterion of 0 turns retirement off. Otherwise
                                 ' countRetired records the day number (numAdministeredExaminee) on
-                                ' which the item reached the criterion.
-                                If retireCriterion <> 0.0 And retireCriterion <= countItemUsage(itembank_presented) Then countRetired(itembank_presented) = numAdministeredExaminee
+                                ' which previous plus current usage reached the criterion.
+                                If retireCriterion <> 0.0 And retireCriterion <= prevItemUsage(itembank_presented) + countItemUsage(itembank_presented) Then countRetired(itembank_presented) = numAdministeredExaminee
                                 uptodateresp(0, t2, q) = itembank_presented
 
 
@@ -732,6 +732,7 @@ Partial Public Class form1
                 MessageBox.Show(message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
                 Button1.Text = "Run Simulation"
+                FileClose(85)
                 Exit Sub
             End If
 
@@ -784,6 +785,7 @@ Partial Public Class form1
                 End Select
             Next
         Catch ex As Exception
+            FileClose(1)
             syntaxError = True
         End Try
     End Sub

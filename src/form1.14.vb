@@ -383,8 +383,8 @@ Partial Public Class form1
     End Sub
 
     ''' <summary>
-    ''' Only the form controls are cleared. The loaded arrays such as preA, preB, contentScript and
-    ''' contentPercent keep their contents.
+    ''' Only the form controls and the counts n and m are cleared. The loaded arrays such as preA,
+    ''' preB, contentScript and contentPercent keep their contents.
     ''' </summary>
     Private Sub ToolStripMenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem3.Click
         TextBox_n.Clear()
@@ -397,6 +397,8 @@ Partial Public Class form1
         TextBox7.Clear()
         ThetaGrid.Rows.Clear()
         ItemBox.Items.Clear()
+        n = 0
+        m = 0
         CheckBox3.Checked = False
         TextBox3.Clear()
         TextBox4.Clear()
@@ -414,6 +416,7 @@ Partial Public Class form1
                     TextBox100.AppendText("[" & DateTime.Now & "] Examinee file, '" & OpenFileDialog2.FileName & "' has been loaded." & vbNewLine)
                     TextBox100.AppendText("[" & DateTime.Now & "] " & n & " examinees were loaded." & vbNewLine)
                 Catch
+                    FileClose(1)
                     TextBox100.AppendText("[" & DateTime.Now & "] SimulCAT detected abnormalities in the examinee file, '" & OpenFileDialog2.FileName & "'." & vbNewLine)
                 End Try
                 ProcessingModeOff()

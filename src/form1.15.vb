@@ -176,11 +176,13 @@ Partial Public Class form1
 
     ''' <summary>
     ''' This also runs for RadioButton51. When RadioButton52 is off, GroupBox16 is disabled and
-    ''' RadioButton81 is forced on, so no choice is left set inside the disabled groups.
+    ''' RadioButton81 is forced on, so no choice is left set inside the disabled groups; when it is
+    ''' on, GroupBox16 is usable again.
     ''' </summary>
     Private Sub RadioButton52_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButton52.CheckedChanged, RadioButton51.CheckedChanged
         If RadioButton52.Checked Then
             GroupBox14.Enabled = True
+            GroupBox16.Enabled = True
             TextBox51.Enabled = False
 
         Else

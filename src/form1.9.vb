@@ -212,7 +212,7 @@ Partial Public Class form1
                     dl = (1 - Prob) * Prob   'dl is P'
                     ni = nd - Prob
                     numer = numer + D * na * ni * ((Prob - dp) / (Prob * (1 - dp)))
-                    denom = denom + (D ^ 2) * (na ^ 2) * dl * ((Prob - dp) / (1 - dp)) ^ 2
+                    denom = denom + (D ^ 2) * (na ^ 2) * dl * ((Prob - dp) / (Prob * (1 - dp))) ^ 2
                 End If
             Next
 
@@ -595,8 +595,8 @@ Partial Public Class form1
     End Function
 
     ''' <summary>
-    ''' Fenced MLE over itemSet row 1. Parameters are loaded only for items with IP(i, j) = 0. Both
-    ''' fences are always appended.
+    ''' Fenced MLE over itemSet row 1. Only the items with IP(i, j) = 0 enter, and both fences are
+    ''' always appended.
     ''' </summary>
     Private Function MLEF_IP(ByVal itemSet(,,) As Integer, IP(,) As Integer, ByVal i As Integer, ByVal k As Integer, ByVal initialTheta As Single)
         '    itemSet = multiple_sita_inte
@@ -637,6 +637,8 @@ Partial Public Class form1
                         da = b(itemSet(0, i, j), 1)
                         dp = c(itemSet(0, i, j), 1)
                         nd = itemSet(1, i, j)
+                    Else
+                        Continue For
                     End If
                 ElseIf j = kk + 1 Then
                     na = 3

@@ -37,7 +37,8 @@ Public Class FileMenuTests
             ParLine("ITEM0001", 2, 1.1, -0.5, 0.2), ParLine("ITEM0002", 2, 0.9, 0.3, 0.1), ParLine("ITEM0003", 2, 1.3, 1.0, 0.15), "", "",
             ParLine("POLY0001", 3, 1.0, 0.4, 0), "   0.50000   0.00000  -0.50000", ""})
         Dim shown = Dismissing(Sub() f.ToolStripMenuItem2.PerformClick(), par)
-        Assert.Contains(f.ToolStripMenuItem2, f.FileToolStripMenuItem2.DropDownItems.Cast(Of ToolStripItem))
+        ' The entry belongs to the visible File menu alone.
+        Assert.Equal({f.FileToolStripMenuItem2}, {f.FileToolStripMenuItem1, f.FileToolStripMenuItem2}.Where(Function(menu) menu.DropDownItems.Contains(f.ToolStripMenuItem2)))
         Assert.Equal({"Open"}, shown)
         Assert.Equal(4, f.ItemBox.Items.Count)
         Assert.Equal({"3PLM", "3PLM", "3PLM", "GRM"}, f.model.Skip(1))
@@ -48,6 +49,8 @@ Public Class FileMenuTests
         File.WriteAllLines(dichotomous, File.ReadAllLines(par).Take(10).Select(Function(l, i) If(i = 2, "            1    3    1", If(i = 3, "    3", l))))
         Dismissing(Sub() f.ToolStripMenuItem2.PerformClick(), dichotomous)
         Assert.Equal(3, f.ItemBox.Items.Count)
+        Assert.StartsWith("a: Mean=1.100", f.Label37.Text)
+        Assert.StartsWith("c: Mean=0.150", f.Label39.Text)
         Dim plot = SimulCAT.My.MyProject.Forms.Form3
         plot.Show()
         Assert.Equal(3, plot.DomainUpDown1.Items.Count)
@@ -98,6 +101,18 @@ Public Class FileMenuTests
             Assert.All(File.ReadAllLines(Path.Combine(folder, name)).Where(Function(l) l <> ""), Sub(l) Assert.Equal("4", l.Split(vbTab)(4)))
         Next
         Assert.Equal("Run Simulation", f.Button1.Text)
+    End Sub
+
+    <Fact>
+    Sub ACueFileWithAMissingEntryLeavesTheNextCueWorking()
+        Dim folder = SyntaxFolder("first", "TextBox51=4")
+        File.WriteAllLines(Path.Combine(folder, "missing.cue"), {"none.scs"})
+        File.WriteAllLines(Path.Combine(folder, "good.cue"), {"first.scs"})
+        Dim f = NewMainForm()
+        Assert.Contains("Error", Dismissing(Sub() f.ToolStripMenuItem8.PerformClick(), Path.Combine(folder, "missing.cue")))
+        Dismissing(Sub() f.ToolStripMenuItem8.PerformClick(), Path.Combine(folder, "good.cue"))
+        Assert.Equal(12, File.ReadAllLines(Path.Combine(folder, "first.SCA")).Count(Function(l) l <> ""))
+        Assert.True(f.TabControl1.Enabled)
     End Sub
 
     <Fact>

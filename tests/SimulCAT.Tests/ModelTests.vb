@@ -140,8 +140,10 @@ Public Class ModelTests
         Dim form As New TestForm("F") With {.itemBlock = New List(Of Item)}
         form.AddItem(New Item("A", "1", "2PLM", 1, "2", "0"))
         form.AddItems(New List(Of Item) From {New Item("B", "1", "2PLM", 1, "2", "0"), New Item("C", "1", "2PLM", 1, "2", "0")})
-        Assert.Equal(3 * 4 * 0.25, CDbl(form.InformationFunction(0)), 5)
-        Assert.Equal(1 / Math.Sqrt(3.0), CDbl(form.SEE(0)), 5)
+        ' Each item gives 4P(1 - P) with P = 1 / (1 + e^-1) at theta 0.5: about 0.786, not a whole number.
+        Dim p = Logistic(1)
+        Assert.Equal(3 * 4 * p * (1 - p), CDbl(form.InformationFunction(0.5F)), 5)
+        Assert.Equal(1 / Math.Sqrt(3 * 4 * p * (1 - p)), CDbl(form.SEE(0.5F)), 5)
         form.RemoveItem(New Item("B", "1", "1PLM", 1, "", "0"))
         Assert.Equal(2, CInt(form.ItemCount()))
         Assert.Equal(0, CInt(form.IsItemIn(New Item("B", "1", "1PLM", 1, "", "0"))))

@@ -17,6 +17,13 @@ Public Class RunTests
         Return Rows(f).Select(Function(r) r(8).Split(","c).Select(Function(x) CInt(x)).ToArray()).ToArray()
     End Function
 
+    ''' <summary>A .wgix file of pretest items.</summary>
+    Private Shared Function PretestFile(items As Integer) As String
+        Dim pretest = Path.Combine(TempFolder(), "pretest.wgix")
+        File.WriteAllLines(pretest, Enumerable.Range(1, items).Select(Function(i) i & vbTab & "1" & vbTab & "3PLM" & vbTab & "2" & vbTab & "1.0" & vbTab & (i / 2 - 1) & vbTab & "0.2"))
+        Return pretest
+    End Function
+
     Private Shared Function FixedLengthRun(examinees As Integer, items As Integer, length As Integer) As SimulCAT.form1
         Dim f = NewRun(examinees, items)
         f.TextBox51.Text = CStr(length)
@@ -76,9 +83,17 @@ Public Class RunTests
     Sub NoEligibleItemStopsTheRunWithItsMessage()
         Dim f = FixedLengthRun(5, 3, 1)
         f.CheckBox23.Checked = True : f.TextBox21.Text = "1"
+        f.CheckBox96.Checked = True
+        f.RadioButton2.Checked = True : f.TextBox12.Text = "1"
+        CallPrivate(f, "ReadinPreitem", PretestFile(2))
         Dim shown = Run(f)
         Assert.Equal(2, shown.Count)
         Assert.Contains("No eligible item available for 4th examinee", f.TextBox100.Text)
+        ' The stop closes every output, so the next run writes them all.
+        f.TextBox21.Text = "2"
+        Assert.Empty(Run(f))
+        Assert.Equal(5, Output(f, ".DAT").Length)
+        Assert.Equal(5, Output(f, ".SCP").Count(Function(l) l <> ""))
     End Sub
 
     <Fact>
@@ -140,6 +155,88 @@ Public Class RunTests
         Assert.Contains("previous item usage information", f.TextBox100.Text)
     End Sub
 
+    ''' <summary>A previous usage file giving every item the same count.</summary>
+    Private Shared Function UsageFile(items As Integer, uses As Integer) As String
+        Dim scu = Path.Combine(TempFolder(), "previous.scu")
+        File.WriteAllLines(scu, Enumerable.Range(1, items).Select(Function(i) i & vbTab & uses & vbTab & "0"))
+        Return scu
+    End Function
+
+    <Fact>
+    Sub AMissingUsageFileEndsTheRunAndTheNextRunWorks()
+        Dim f = FixedLengthRun(6, 20, 3)
+        f.CheckBox6.Checked = True : f.TextBox17.Text = Path.Combine(TempFolder(), "none.scu")
+        Assert.Equal({"Error"}, Run(f))
+        Assert.True(f.TabControl1.Enabled And f.MenuStrip1.Enabled)
+        f.TextBox17.Text = UsageFile(20, 0)
+        Assert.Empty(Run(f))
+        Assert.Equal(6, Rows(f).Length)
+    End Sub
+
+    <Fact>
+    Sub PreviousUsageCountsTowardTheRetirementDay()
+        ' Two previous uses and a criterion of 3: an item retires at its first use in this run.
+        Dim f = FixedLengthRun(10, 40, 3)
+        f.CheckBox6.Checked = True : f.TextBox17.Text = UsageFile(40, 2)
+        f.CheckBox23.Checked = True : f.TextBox21.Text = "3"
+        Assert.Empty(Run(f))
+        Dim used = Output(f, ".SCU").Select(Function(l) l.Split(vbTab)).Where(Function(u) u(1) <> "0").ToList()
+        Assert.Equal(30, used.Count)
+        Assert.All(used, Sub(u) Assert.NotEqual("0", u(2)))
+    End Sub
+
+    ''' <summary>
+    ''' The 3PL maximum likelihood estimate by Fisher scoring from 0, steps capped at 1, done when a
+    ''' step is under 0.001 within 20 rounds (else NaN). P is kept within [0.00001, 0.99999], as the
+    ''' fenced estimators keep it.
+    ''' </summary>
+    Private Shared Function Mle(items As IEnumerable(Of (a As Double, b As Double, c As Double, u As Integer))) As Double
+        Dim theta = 0.0
+        For round = 1 To 20
+            Dim score = 0.0, information = 0.0
+            For Each it In items
+                Dim logistic = 1 / (1 + Math.Exp(-1.702 * it.a * (theta - it.b)))
+                Dim p = Math.Min(0.99999, Math.Max(0.00001, it.c + (1 - it.c) * logistic))
+                ' The score and information of the 3PL item: (P - c) / (1 - c) is the logistic part.
+                score += 1.702 * it.a * (it.u - p) * logistic / p
+                information += (1.702 * it.a) ^ 2 * (1 - p) * p * (logistic / p) ^ 2
+            Next
+            Dim change = Math.Max(-1, Math.Min(1, score / information))
+            theta += change
+            If Math.Abs(change) < 0.001 Then Return theta
+        Next
+        Return Double.NaN
+    End Function
+
+    <Fact>
+    Sub PocketEstimatesUseOnlyTheResponsesOutsideThePocket()
+        ' A moving window of 3: at the jth item the pocket holds the last three, so items 1 to
+        ' j - 3 are estimated on.
+        Dim f = FixedLengthRun(30, 60, 10)
+        f.RadioButton83.Checked = True : f.TextBox11.Text = "3"
+        f.CheckBox91.Checked = True : f.CheckBox92.Checked = True
+        For Each fenced In {False, True}
+            If fenced Then f.RadioButton46.Checked = True Else f.RadioButton43.Checked = True
+            Assert.Empty(Run(f))
+            Dim compared = 0
+            For Each r In Rows(f)
+                Dim taken = r(10).Split(","c).Select(Function(x) CInt(x)).ToArray()
+                Dim interim = r(11).Split(","c).Select(Function(x) CDbl(x)).ToArray()
+                For j = 4 To 9
+                    Dim outside = Enumerable.Range(0, j - 3).Select(Function(p) (CDbl(f.a(taken(p), 1)), CDbl(f.b(taken(p), 1)), CDbl(f.c(taken(p), 1)), CInt(CStr(r(9)(p))))).ToList()
+                    ' The fences are items with a = 3 and c = 0, right at -3.5 and wrong at 3.5.
+                    If fenced Then outside.AddRange({(3.0, -3.5, 0.0, 1), (3.0, 3.5, 0.0, 0)})
+                    ' Choosing MLE also turned on the truncation of estimates to [-3, 3].
+                    Dim expected = Math.Max(-3, Math.Min(3, Mle(outside)))
+                    If Double.IsNaN(expected) Then Continue For
+                    Assert.InRange(interim(j), expected - 0.01, expected + 0.01)
+                    compared += 1
+                Next
+            Next
+            Assert.True(compared > 30)
+        Next
+    End Sub
+
     <Fact>
     Sub ContentBalancingByScriptAndByWeight()
         Dim f = FixedLengthRun(10, 40, 6)
@@ -197,10 +294,13 @@ Public Class RunTests
         f.CheckBox95.Checked = True : f.CheckBox99.Checked = True : f.CheckBox96.Checked = True
         Assert.Empty(Run(f))
         Dim results = Rows(f)
-        Dim maxTheta = results.Max(Function(r) CDbl(r(3)))
-        Dim trueSee = results.Where(Function(r) CDbl(r(3)) < maxTheta).Average(Function(r) CDbl(r(8).Split(","c).Last()))
-        Dim line = Output(f, "_ErrStats.txt").First(Function(l) l.StartsWith("SEE(true)"))
-        Assert.InRange(CDbl(line.Split("="c)(1)), trueSee - 0.001, trueSee + 0.001)
+        ' The overall rows cover every examinee, the one with the largest true theta included.
+        Dim overall = Output(f, "_ErrStats.txt").Where(Function(l) l.Contains("=")).ToDictionary(Function(l) l.Split("="c)(0).Trim(), Function(l) CDbl(l.Split("="c)(1)))
+        Assert.Equal(30, overall("N"))
+        Dim bias = results.Average(Function(r) CDbl(r(5)) - CDbl(r(3)))
+        Assert.InRange(overall("BIAS"), bias - 0.001, bias + 0.001)
+        Dim trueSee = results.Average(Function(r) CDbl(r(8).Split(","c).Last()))
+        Assert.InRange(overall("SEE(true)"), trueSee - 0.001, trueSee + 0.001)
         Assert.Equal(30, Output(f, ".DAT").Length)
         Assert.Contains(Output(f, ".LOG"), Function(l) l.Contains("Full response maxtrix for replication 1 has been saved"))
     End Sub
@@ -256,14 +356,19 @@ Public Class RunTests
             Assert.Empty(Run(f))
             Assert.Equal(8, Rows(f).Length)
         Next
+        ' Variable Length, whatever was chosen before, leaves the review options usable.
+        f.RadioButton52.Checked = True : f.RadioButton51.Checked = True : f.RadioButton52.Checked = True
+        Assert.True(f.GroupBox16.Enabled)
+        f.RadioButton84.Checked = True
+        f.CheckBox52.Checked = True : f.TextBox53.Text = "10"
+        Assert.Empty(Run(f))
+        Assert.Equal(8, Rows(f).Length)
     End Sub
 
     <Fact>
     Sub PretestItemsAreAdministeredAndSaved()
         Dim f = FixedLengthRun(8, 40, 5)
-        Dim pretest = Path.Combine(TempFolder(), "pretest.wgix")
-        File.WriteAllLines(pretest, Enumerable.Range(1, 4).Select(Function(i) i & vbTab & "1" & vbTab & "3PLM" & vbTab & "2" & vbTab & "1.0" & vbTab & (i / 2 - 1) & vbTab & "0.2"))
-        CallPrivate(f, "ReadinPreitem", pretest)
+        CallPrivate(f, "ReadinPreitem", PretestFile(4))
         f.RadioButton2.Checked = True : f.TextBox12.Text = "2"
         Assert.Empty(Run(f))
         Assert.Equal(8, Output(f, ".SCP").Count(Function(l) l <> ""))

@@ -122,5 +122,24 @@ Public Class StepOneTests
         Assert.Equal(0, f.ItemBox.Items.Count)
         Assert.Equal(0, f.ThetaGrid.Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
         Assert.Equal("", f.TextBox_m.Text)
+        Assert.Equal({"Plotting Aborted"}, Dismissing(Sub() f.Button4.PerformClick()))
+        Assert.Equal({"Error"}, Run(f))
+        Assert.True(f.TabControl1.Enabled And f.MenuStrip1.Enabled)
+    End Sub
+
+    <Fact>
+    Sub AFaultyExamineeFileLeavesTheNextLoadAndRunWorking()
+        Dim f = NewRun(5, 20)
+        Dim folder = TempFolder()
+        Dim bad = Path.Combine(folder, "bad.wge")
+        File.WriteAllLines(bad, {"1" & vbTab & "0.5" & vbTab & "x"})
+        Dismissing(Sub() f.ToolStripMenuItem5.PerformClick(), bad)
+        Assert.Contains("abnormalities in the examinee file", f.TextBox100.Text)
+        Dim good = Path.Combine(folder, "good.wge")
+        File.WriteAllLines(good, Enumerable.Range(1, 4).Select(Function(i) i & vbTab & "0.5"))
+        Dismissing(Sub() f.ToolStripMenuItem5.PerformClick(), good)
+        Assert.Equal(4, f.n)
+        Assert.Empty(Run(f))
+        Assert.Equal(4, File.ReadAllLines(f.TextBox4.Text).Count(Function(l) l <> ""))
     End Sub
 End Class
