@@ -59,6 +59,7 @@ Partial Public Class form1
             ElseIf RadioButton222.Checked Then
                 TextBox100.AppendText("[" & DateTime.Now & "] A series of simulations to derive item exposure parameter have started." & vbCrLf)
                 DeriveExpParam(Path.GetDirectoryName(TextBox4.Text) & "\" & Path.GetFileNameWithoutExtension(TextBox4.Text) & ".SCE")
+                If getVariableError Then Exit Sub
                 TextBox100.AppendText("[" & DateTime.Now & "] A series of simulations to derive item exposure parameter have been completed." & vbCrLf)
             End If
         End If

@@ -117,6 +117,10 @@ Partial Public Class form1
 
                 getVariableError = True
                 MessageBox.Show("Errors occured during loading the previous item usage data. Process aborted.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                FileClose(1)
+                FileClose(2)
+                FileClose(31)
+                ProcessingModeOff()
                 Exit Sub
 
             End Try
@@ -287,6 +291,7 @@ Partial Public Class form1
                                                           "No items available in the content area " & contentArea & "." & vbCrLf)
                                     FileClose(1)
                                     FileClose(2)
+                                    getVariableError = True
 
                                     ProcessingModeOff()
                                     Exit Sub

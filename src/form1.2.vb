@@ -217,6 +217,7 @@ Partial Public Class form1
                 Try
                     ReadInExpParam(TextBox19.Text)
                 Catch ex As Exception
+                    FileClose(28)
                     getVariableError = True
                     MessageBox.Show("Invalid Item Exposure Parameter Input (or issues with the data file). Process aborted.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
@@ -308,6 +309,7 @@ Partial Public Class form1
                 TextBox100.AppendText("[" & CType(DateTime.Now, String) & "] Initial theta value has been loaded from " + TextBox49.Text & ".")
 
             Catch ex As Exception
+                FileClose(2)
                 getVariableError = True
                 MessageBox.Show("Errors occured during loading the initial theta data from the file. Process aborted.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
@@ -472,6 +474,7 @@ Partial Public Class form1
                 End If
 
             Catch ex As Exception
+                FileClose(2)
                 getVariableError = True
                 MessageBox.Show("Errors occured during loading the DIF/drift item data. Process aborted.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub

@@ -173,6 +173,62 @@ Public Class RunTests
         Assert.Equal(6, Rows(f).Length)
     End Sub
 
+    ''' <summary>
+    ''' Runs with a file one line long in the box, which the run refuses, then with the sound file
+    ''' of the same name, which must load.
+    ''' </summary>
+    Private Shared Sub AShortFileThenTheSoundOne(f As SimulCAT.form1, box As TextBox, name As String, sound As IEnumerable(Of String))
+        box.Text = Path.Combine(TempFolder(), name)
+        File.WriteAllLines(box.Text, sound.Take(1))
+        Assert.Equal({"Error"}, Run(f))
+        box.Text = Path.Combine(TempFolder(), name)
+        File.WriteAllLines(box.Text, sound)
+        Assert.Empty(Run(f))
+        Assert.Equal(6, Rows(f).Length)
+    End Sub
+
+    <Fact>
+    Sub AShortExposureParameterFileDoesNotBlockTheNextLoad()
+        Dim f = FixedLengthRun(6, 20, 3)
+        f.RadioButton22.Checked = True : f.RadioButton23.Checked = True : f.RadioButton221.Checked = True
+        AShortFileThenTheSoundOne(f, f.TextBox19, "run.sce", Enumerable.Range(1, 20).Select(Function(i) i & vbTab & "0.5"))
+    End Sub
+
+    <Fact>
+    Sub AShortInitialThetaFileDoesNotBlockTheNextLoad()
+        Dim f = FixedLengthRun(6, 20, 3)
+        f.RadioButton47.Checked = True
+        AShortFileThenTheSoundOne(f, f.TextBox49, "start.wge", Enumerable.Range(1, 6).Select(Function(i) i & vbTab & "0.5"))
+    End Sub
+
+    <Fact>
+    Sub AShortDifFileDoesNotBlockTheNextLoad()
+        Dim f = FixedLengthRun(6, 20, 3)
+        f.CheckBox4.Checked = True
+        AShortFileThenTheSoundOne(f, f.TextBox16, "dif.wgix", Enumerable.Range(1, 20).Select(Function(i) i & vbTab & "1" & vbTab & "3PLM" & vbTab & "2" & vbTab & "1.0" & vbTab & "0" & vbTab & "0"))
+    End Sub
+
+    <Fact>
+    Sub AStopInsideTheDerivationEndsTheRun()
+        Dim f = FixedLengthRun(5, 3, 1)
+        f.RadioButton22.Checked = True : f.RadioButton23.Checked = True : f.RadioButton222.Checked = True
+        f.TextBox22.Text = "2"
+        ' A usage file shorter than the pool: its message once, then the window usable.
+        f.CheckBox6.Checked = True : f.TextBox17.Text = UsageFile(2, 0)
+        Assert.Equal({"Error"}, Run(f))
+        Assert.True(f.TabControl1.Enabled And f.MenuStrip1.Enabled)
+        ' A sound one, and a retirement at one use that leaves the 4th examinee no item.
+        f.TextBox17.Text = UsageFile(3, 0)
+        f.CheckBox23.Checked = True : f.TextBox21.Text = "1"
+        Run(f)
+        Assert.Single(f.TextBox100.Lines, Function(l) l.Contains("stopped processing"))
+        Assert.True(f.TabControl1.Enabled And f.MenuStrip1.Enabled)
+        Assert.DoesNotContain("have been completed", f.TextBox100.Text)
+        f.CheckBox23.Checked = False
+        Assert.Empty(Run(f))
+        Assert.Equal(5, Rows(f).Length)
+    End Sub
+
     <Fact>
     Sub PreviousUsageCountsTowardTheRetirementDay()
         ' Two previous uses and a criterion of 3: an item retires at its first use in this run.
