@@ -272,7 +272,9 @@ Public Class DorreNia
 
     ''' <summary>
     ''' Finds the theta where the test characteristic curve equals the summed score, assuming TCC
-    ''' rises with theta. The maximum score adds km - 1 per item.
+    ''' rises with theta. The maximum score adds km - 1 per item. The search stays within -9 to 9,
+    ''' so a score the curve never reaches, such as one below the sum of the c parameters, gives
+    ''' -9 (or 9).
     ''' </summary>
     Shared Function FindTheta4SummedScore_CSM(ByVal Items As List(Of Item), ByVal SumScore As Single, ByVal decimalTarget As Integer)
         Dim totalScore As Integer = 0
@@ -294,11 +296,11 @@ Public Class DorreNia
             If SumScore = TCC(Items, result) Then
                 Exit For
             ElseIf SumScore > TCC(Items, result) Then
-                Do While SumScore > TCC(Items, result)
+                Do While SumScore > TCC(Items, result) And result < 9
                     result += step_length
                 Loop
             ElseIf SumScore < TCC(Items, result) Then
-                Do While SumScore < TCC(Items, result)
+                Do While SumScore < TCC(Items, result) And result > -9
                     result -= step_length
                 Loop
             End If
@@ -334,11 +336,11 @@ Public Class DorreNia
                     If SumScore = TCC(Items, result) Then
                         Exit For
                     ElseIf SumScore > TCC(Items, result) Then
-                        Do While SumScore > TCC(Items, result)
+                        Do While SumScore > TCC(Items, result) And result < 9
                             result += step_length
                         Loop
                     ElseIf SumScore < TCC(Items, result) Then
-                        Do While SumScore < TCC(Items, result)
+                        Do While SumScore < TCC(Items, result) And result > -9
                             result -= step_length
                         Loop
                     End If

@@ -91,14 +91,20 @@ Partial Public Class form1
         OpenFileDialog7.Filter = "PARSCALE item parameter files (*.par)|*.par|All Files (*.*)|*.*"
         If OpenFileDialog7.ShowDialog() = Windows.Forms.DialogResult.OK _
                 AndAlso OpenFileDialog7.FileName.Length > 0 Then
-            ImportItem(OpenFileDialog7.FileName)
+            Try
+                ImportItem(OpenFileDialog7.FileName)
+            Catch ex As Exception
+                ' A line that does not parse stops the import; file 71 is released for the next.
+                FileClose(71)
+                MessageBox.Show("Incorrect data or format in the line", "ERROR")
+            End Try
         End If
     End Sub
 
     Private Sub ImportItem(ByVal parname)
 
-        ' Number 71 must not already be open. It is released only by the FileClose at the end of
-        ' this routine.
+        ' Number 71 must not already be open. It is released by the FileClose at the end of this
+        ' routine, or by the caller's Catch when a line does not parse.
         FileOpen(71, parname, OpenMode.Input, OpenAccess.Default)
 
         LineInput(71)
@@ -358,7 +364,8 @@ Partial Public Class form1
     End Sub
 
     Private Sub Form1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ThetaGrid.DoubleClick
-        If e.Button = Windows.Forms.MouseButtons.Right Then
+        ' The grid's blank new row, or no current row, has nothing to remove.
+        If e.Button = Windows.Forms.MouseButtons.Right AndAlso ThetaGrid.CurrentRow IsNot Nothing AndAlso Not ThetaGrid.CurrentRow.IsNewRow Then
             Dim i As Integer
             i = ThetaGrid.CurrentRow.Index()
             ThetaGrid.Rows.RemoveAt(i)

@@ -97,10 +97,17 @@ Public Class Form2
         Catch ex As Exception
             MessageBox.Show("Your input has invalid value(s). Please check your input.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
-        If lBound > uBound Then
+        If lBound >= uBound Then
             MessageBox.Show("Your input has invalid value(s). Please check your input.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             TextBox1.Text = "-3"
             TextBox2.Text = "3"
+            lBound = -3
+            uBound = 3
+        End If
+        If nIntervals < 1 Then
+            MessageBox.Show("Your input has invalid value(s). Please check your input.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            TextBox3.Text = "12"
+            nIntervals = 12
         End If
     End Sub
 
@@ -187,7 +194,7 @@ Public Class Form2
         Dim curve As New Bitmap(PictureBox1.Width, PictureBox1.Height)
         Dim curveGraph As Graphics = Graphics.FromImage(curve)
 
-        curveGraph.FillRectangle(New SolidBrush(Color.White), 0, 0, PictureBox1.Width, PictureBox1.Height)
+        curveGraph.FillRectangle(Brushes.White, 0, 0, PictureBox1.Width, PictureBox1.Height)
 
         Dim stepSize As Single = (uBound - lBound) / nIntervals
         ' Index 0 counts values below lBound, 1 to nIntervals are the bins, and nIntervals + 1
@@ -437,7 +444,10 @@ Public Class Form2
         Label8.Text = "SD = " & Format(stdVal, "0.00000")
         Label9.Text = "Skewness = " & Format(skewness, "0.00")
         Label10.Text = "Kurtosis(ex) = " & Format(kurtosis, "0.00")
+        Dim oldImage As Image = PictureBox1.Image
         PictureBox1.Image = curve
+        If oldImage IsNot Nothing Then oldImage.Dispose()
+        curveGraph.Dispose()
 
         ' Set only by Button1_Click around its Plot call, so the file holds exactly the bitmap
         ' just drawn.
@@ -459,8 +469,8 @@ Public Class Form2
     End Function
 
     ''' <summary>
-    ''' lBound maps to design x 0 and uBound to 600. Equal bounds divide by zero; updateInput
-    ''' rejects only lBound &gt; uBound.
+    ''' lBound maps to design x 0 and uBound to 600. updateInput rejects lBound &gt;= uBound, which
+    ''' would divide by zero or turn the axis round.
     ''' </summary>
     Function theta2Curve(ByVal theta As Single)
         Dim x As Integer = 600 * (theta - lBound) / (uBound - lBound)
@@ -517,15 +527,15 @@ Public Class Form2
     End Function
 
     ''' <summary>
-    ''' Rounds a count up to a multiple of a power of ten for the y-axis top. The exponent is
-    ''' Math.Log10 converted to Integer, which rounds rather than truncates: 12 gives base 1 and
-    ''' returns 20, while 37 gives base 2 and returns 100. Zero returns 0.
+    ''' Rounds a count up to a multiple of a power of ten for the y-axis top. The exponent is the
+    ''' floor of Math.Log10: 12 gives base 1 and returns 20, and 37 gives base 1 and returns 40.
+    ''' Zero returns 0.
     ''' </summary>
     Function ComputeMaxYaxis(ByVal maximum As Single)
         Dim maxYaxis As Integer = 0
         Dim intMax As Integer = maximum
         If intMax = 0 Then Return maxYaxis
-        Dim base As Integer = Math.Log10(maximum)
+        Dim base As Integer = Math.Floor(Math.Log10(maximum))
         For i As Integer = 0 To 9
             If i * (10 ^ base) <= maximum Then
                 maxYaxis = (i + 1) * (10 ^ base)

@@ -19,7 +19,7 @@ Partial Public Class Form3
         ' new size on the next call.
         Dim bmpSourceImage As New Bitmap(PictureBox1.Width, PictureBox1.Height)
         Dim gInt As Graphics = Graphics.FromImage(bmpSourceImage)
-        gInt.FillRectangle(New SolidBrush(Color.White), 0, 0, PictureBox1.Width, PictureBox1.Height)
+        gInt.FillRectangle(Brushes.White, 0, 0, PictureBox1.Width, PictureBox1.Height)
 
         ' A mouse position of exactly (0,0) means no crosshair. The crosshair is drawn before
         ' everything else so that the axes and curves paint over it.
@@ -36,8 +36,8 @@ Partial Public Class Form3
             curveTop = 20
         End If
 
-        ' LoadTempPar is paired with UnloadTempPar at the end of this method. The Exit Sub paths
-        ' below return before UnloadTempPar is reached.
+        ' LoadTempPar is paired with UnloadTempPar at the end of this method, and the Exit Sub
+        ' paths below undo it first.
         If tempPlot = True Then
             LoadTempPar()
         End If
@@ -55,10 +55,12 @@ Partial Public Class Form3
             ' its previous image.
             If (uBound - lBound) < 1 Then
                 MessageBox.Show("The range of theta has to be larger than 1. Process aborted.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                If tempPlot = True Then UnloadTempPar()
                 Exit Sub
             End If
         Catch ex As Exception
             MessageBox.Show("The range of theta was invalid. Process aborted.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            If tempPlot = True Then UnloadTempPar()
             Exit Sub
         End Try
 
@@ -153,6 +155,8 @@ Partial Public Class Form3
             If CheckBox1.Checked = True Then
                 gInt.DrawString(subtitle, SubtitleFont, Brushes.Black, PictureBox1.Width / 2 - width2 / 2, 25)
             End If
+            NewFont.Dispose()
+            SubtitleFont.Dispose()
         End If
         Dim y1 As Integer
         Dim startX As Integer
@@ -261,7 +265,7 @@ Partial Public Class Form3
                             End If
                             If x = Y Then
                                 pro = form1.non(itemIndex, j)
-                            ElseIf x > Y And x < Y + step_nonP Then
+                            ElseIf x > Y And x < Y + step_nonP And j < form1.cate(itemIndex) Then
                                 alpha = x - Y
                                 ' This is linear interpolation between node j and node j + 1,
                                 ' equal to non(j) + (non(j+1) - non(j)) × alpha / step. For
@@ -628,6 +632,7 @@ Partial Public Class Form3
                             measurestring = gInt.MeasureString("NRM items do NOT contribute to computing the TCF.", MyFont)
                             Dim widthT As Object = measurestring.Width
                             gInt.DrawString("NRM items do NOT contribute to computing the TCF.", MyFont, Brushes.Red, PictureBox1.Width - widthT, PictureBox1.Height - 18)
+                            MyFont.Dispose()
                         End If
 
                     Next m
@@ -809,9 +814,9 @@ Partial Public Class Form3
                             prob_expect_square(v1) = prob_expect_square(v1) + v * pro(v, v1)
                         Next
                         prob_expect_square(v1) = prob_expect_square(v1) ^ 2
-                        ' This is the score variance E[v²] − (E[v])² at this theta. For example,
-                        ' scores 0/1 with probabilities 0.5/0.5 give 0.5 − 0.25 = 0.25.
-                        pro_star(form1.cate(itemIndex), v1) = prob_square(v1) - prob_expect_square(v1) 'item V(theta)
+                        ' This is D² times the score variance E[v²] − (E[v])² at this theta. For
+                        ' example, scores 0/1 with probabilities 0.5/0.5 give 0.5 − 0.25 = 0.25.
+                        pro_star(form1.cate(itemIndex), v1) = form1.D ^ 2 * (prob_square(v1) - prob_expect_square(v1)) 'item V(theta)
                         If pro_star(form1.cate(itemIndex), v1) > maxI Then maxI = pro_star(form1.cate(itemIndex), v1)
                     Next
                     ' Rows 0..cate-1 split the total by category probability and are filled here.
@@ -919,7 +924,7 @@ Partial Public Class Form3
                         prob_expect_square(v1) = prob_expect_square(v1) ^ 2
                         ' The same variance-based total as in the partial-credit block, from the
                         ' rating-scale category probabilities.
-                        pro_star(form1.cate(itemIndex), v1) = prob_square(v1) - prob_expect_square(v1)
+                        pro_star(form1.cate(itemIndex), v1) = form1.D ^ 2 * (prob_square(v1) - prob_expect_square(v1))
                         If pro_star(form1.cate(itemIndex), v1) > maxI Then maxI = pro_star(form1.cate(itemIndex), v1)
                     Next
                     For w = 0 To CInt(form1.cate(itemIndex))
@@ -1125,7 +1130,7 @@ Partial Public Class Form3
                                 prob_expect_square(i0) = prob_expect_square(i0) + v * pro(v, i0)
                             Next
                             prob_expect_square(i0) = prob_expect_square(i0) ^ 2
-                            sumI(i0) = sumI(i0) + (prob_square(i0) - prob_expect_square(i0))
+                            sumI(i0) = sumI(i0) + form1.D ^ 2 * (prob_square(i0) - prob_expect_square(i0))
                         End If
                         If form1.model(m) = "GPCM" Then
                             Dim cprob(10) As Single
@@ -1207,7 +1212,7 @@ Partial Public Class Form3
                                 prob_expect_square(i0) = prob_expect_square(i0) + v * pro(v, i0)
                             Next
                             prob_expect_square(i0) = prob_expect_square(i0) ^ 2
-                            sumI(i0) = sumI(i0) + (prob_square(i0) - prob_expect_square(i0))
+                            sumI(i0) = sumI(i0) + form1.D ^ 2 * (prob_square(i0) - prob_expect_square(i0))
                         End If
                         If form1.model(m) = "NRM" Then
                             Dim resp(form1.cate(m), gridWidth) As Single
@@ -1243,7 +1248,7 @@ Partial Public Class Form3
                             Next C
                             sumI(i0) = sumI(i0) + TI
                         End If
-                        If form1.model(itemIndex) = "NON" Then
+                        If form1.model(m) = "NON" Then
                             measurestring = gInt.MeasureString("WinGen cannot compute information fuctions for the non-parametric model.", Me.Font)
                             Dim widthN As Object = measurestring.Width
                             gInt.DrawString("WinGen cannot compute information fuctions for the non-parametric model.", Me.Font, Brushes.Red, resizeW(300) - widthN, resizeH(200))
@@ -1264,6 +1269,7 @@ Partial Public Class Form3
                     ReDim Preserve curve(i0)
                     gInt.DrawCurve(PenPRESET(11), curve)
                 Catch ex As Exception
+                    If tempPlot = True Then UnloadTempPar()
                     Exit Sub
                 End Try
 
@@ -1301,7 +1307,10 @@ Partial Public Class Form3
 
         ' The image is shown before it is saved. The saved file therefore holds exactly what is on
         ' screen, including the crosshair.
+        Dim oldImage As Image = PictureBox1.Image
         PictureBox1.Image = bmpSourceImage
+        If oldImage IsNot Nothing Then oldImage.Dispose()
+        gInt.Dispose()
 
         If imageSave Then
             ' The file is always written in JPEG format, whatever extension

@@ -35,6 +35,7 @@ Partial Public Class Form3
         ComboBox1.Items.Add("GPCM")
         ComboBox1.Items.Add("NRM")
         ComboBox1.Items.Add("NON-parametric")
+        ComboBox1.Items.Add("MC3PLM")
         ' No item is selected, so there is nothing to load or plot.
         If DomainUpDown1.SelectedIndex = -1 Then Exit Sub
 
@@ -48,7 +49,8 @@ Partial Public Class Form3
     End Sub
 
     Public Sub LoadToTextboxes()
-        ComboBox1.SelectedItem = Form1.model(itemIndex).ToUpper
+        ' A stored "NON" is listed as "NON-parametric".
+        ComboBox1.SelectedItem = If(Form1.model(itemIndex).ToUpper = "NON", "NON-parametric", Form1.model(itemIndex).ToUpper)
 
         If ComboBox1.Text = "1PLM" Then
             TextBox3.Text = "1.000"
@@ -136,6 +138,32 @@ Partial Public Class Form3
             TextBox4.Enabled = True
             TextBox5.Text = ""
             TextBox5.Enabled = False
+        End If
+
+        If ComboBox1.Text = "NON-parametric" Then
+            TextBox3.Text = ""
+            TextBox3.Enabled = False
+            TextBox4.Text = ""
+            TextBox4.Enabled = False
+            Dim tempString = ""
+            For j As Integer = 1 To Form1.cate(itemIndex)
+                tempString = tempString & Format(Form1.non(itemIndex, j), "#0.000") & ","
+            Next
+            TextBox5.Text = tempString.TrimEnd(",")
+            TextBox5.Enabled = True
+        End If
+
+        If ComboBox1.Text = "MC3PLM" Then
+            Dim tempString = ""
+            For j As Integer = 1 To Form1.nDim
+                tempString = tempString & Format(Form1.a(itemIndex, j), "#0.000") & ","
+            Next
+            TextBox3.Text = tempString.TrimEnd(",")
+            TextBox3.Enabled = True
+            TextBox4.Text = Format(Form1.b(itemIndex, 1), "0.000")
+            TextBox4.Enabled = True
+            TextBox5.Text = Format(Form1.c(itemIndex, 1), "0.000")
+            TextBox5.Enabled = True
         End If
 
     End Sub

@@ -103,13 +103,13 @@ Partial Public Class Form3
 
     ''' <summary>
     ''' Rounds the maximum up to the next step at its order of magnitude. Example: 270 gives
-    ''' orderBase 2 and a result of 300.
+    ''' orderBase 2 and a result of 300, and 420 gives 500.
     ''' </summary>
     Public Function ComputeMaxYaxis(ByVal maximum As Single)
         Dim mx As Integer = 0
         ' Maximums up to 0.5 round to zero and return 0.
         If CInt(maximum) = 0 Then Return mx
-        Dim orderBase As Integer = Round(Log10(maximum))
+        Dim orderBase As Integer = Floor(Log10(maximum))
         For c = 0 To 9
             If c * (10 ^ orderBase) <= maximum Then
                 mx = Round((c + 1) * (10 ^ orderBase))

@@ -53,6 +53,9 @@ Partial Public Class form1
                     getVariableError = True
                     MessageBox.Show("Errors occured during loading the item paramter data. Process aborted.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     TextBox100.AppendText("[" & DateTime.Now & "] Errors occured during loading the item paramter data. Process aborted." & vbCrLf)
+                    FileClose(1)
+                    FileClose(2)
+                    FileClose(28)
                     ProcessingModeOff()
                     Exit Sub
                 End Try
@@ -663,7 +666,7 @@ Partial Public Class form1
                         ieKLG(ieKLG.Count - 1).thetaEstSEE.Add(se(k_th, terminate(k_th)))
                         ieKLG(ieKLG.Count - 1).trueThetaSEE.Add(trueThetaSEE(k_th, terminate(k_th)))
 
-                        s = s & String.Format("{0,6}", Format(ThetaGrid.Rows(n_exam - itemAdm + k_th - 1).Cells(1).Value, ""), "0.000") & Chr(9)
+                        s = s & String.Format("{0,6}", Format(CDbl(ThetaGrid.Rows(n_exam - itemAdm + k_th - 1).Cells(1).Value), "0.000")) & Chr(9)
                         s = s & CStr(terminate(k_th)) & Chr(9)
                         If Not RadioButton81.Checked Then
                             s = s & CStr(pocketItemCount(k_th)) & Chr(9)
@@ -728,7 +731,7 @@ Partial Public Class form1
                             Dim pretestline As String
                             pretestline = ""
                             pretestline = pretestline + (CStr(n_exam - itemAdm + k_th) & "         ").Substring(0, 8) + "  "
-                            pretestline = pretestline + String.Format("{0,6}", Format(ThetaGrid.Rows(n_exam - itemAdm + k_th - 1).Cells(1).Value, ""), "0.00000").Substring(0, 6) + "  "
+                            pretestline = pretestline + String.Format("{0,6}", Format(CDbl(ThetaGrid.Rows(n_exam - itemAdm + k_th - 1).Cells(1).Value), "0.00000")).Substring(0, 6) + "  "
                             ' "0.00000" always gives at least 7 characters, so Substring(0, 6)
                             ' cannot fail. It cuts rather than rounds: -1.23456 becomes "-1.234".
                             pretestline = pretestline + String.Format("{0,6}", Format(theta(k_th, terminate(k_th)), "0.00000")).Substring(0, 6) + "  "

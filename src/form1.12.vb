@@ -108,13 +108,14 @@ Partial Public Class form1
                 For k = 1 To j - 1
                     If IP(i, k) = 1 Then
                         IP_review(i) += 1
-                        ' A pocketed item becomes the new minimum with chance 0.5 if it lies
-                        ' within 0.5 of the current minimum, otherwise with chance 0.7.
+                        ' The first pocketed item becomes the minimum for certain. A later one
+                        ' becomes the new minimum with chance 0.5 if it lies within 0.5 of the
+                        ' current minimum, otherwise with chance 0.7.
                         Dim diff_p As Single = b(admin(0, i, k), 1) - setting(1)
                         Dim proc2 As Single = 0
                         If setting(1) = 99999 Then proc2 = det_criterium_proc2
-                        If Abs(diff_p) < 0.5 Then proc2 = det_criterium_proc0
-                        If Abs(diff_p) >= 0.5 Then proc2 = det_criterium_proc1
+                        If setting(1) <> 99999 And Abs(diff_p) < 0.5 Then proc2 = det_criterium_proc0
+                        If setting(1) <> 99999 And Abs(diff_p) >= 0.5 Then proc2 = det_criterium_proc1
                         Dim invoke_review_proc2 As Boolean = False
                         checkRand1 = Rnd()
                         If checkRand1 <= proc2 Then invoke_review_proc2 = True

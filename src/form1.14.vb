@@ -11,7 +11,8 @@ Partial Public Class form1
         FileOpen(8, scc, OpenMode.Input)
         Dim NewLine As String
         Dim splitLine() As String
-        NewLine = LineInput(8)
+        ' An empty file gives an empty first line, which the format check below refuses.
+        NewLine = If(EOF(8), "", LineInput(8))
         ListBox1.Items.Clear()
         ' The first line selects the format. A line containing "scr" gives integer script pairs,
         ' "wei" gives weight pairs, and anything else aborts. Reading stops at end of file or at
@@ -44,9 +45,9 @@ Partial Public Class form1
             ' Preserve can only resize the last dimension, which is why each entry runs along the
             ' second index. The result keeps columns 0..a, and column 0 stays unused.
             ReDim Preserve contentScript(1, a)
-            TextBox100.AppendText("[" & DateTime.Now & "] Content script file has been loaded.")
+            TextBox100.AppendText("[" & DateTime.Now & "] Content script file has been loaded." & vbCrLf)
 
-            TextBox100.AppendText("[" & DateTime.Now & "] The script contained content informaton for " & a & " items.")
+            TextBox100.AppendText("[" & DateTime.Now & "] The script contained content informaton for " & a & " items." & vbCrLf)
         ElseIf NewLine.ToLower.Contains("wei") Then
             Me.RadioButton33.Checked = True
             Dim a As Integer = 0

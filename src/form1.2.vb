@@ -132,9 +132,13 @@ Partial Public Class form1
         If RadioButton16.Checked = True Then itemSelectionMethod = 5
         If RadioButton17.Checked = True Then itemSelectionMethod = 6
         If RadioButton18.Checked = True Then
-            ' This conversion, and the one for ipsize at the end, are outside any Try. Invalid
-            ' text here throws to the caller instead of setting getVariableError.
-            c_KLI = CType(TextBox15.Text, Single)
+            Try
+                c_KLI = CType(TextBox15.Text, Single)
+            Catch ex As Exception
+                getVariableError = True
+                MessageBox.Show("Invalid input (KLI constant). Process aborted.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End Try
             itemSelectionMethod = 7
         End If
 
@@ -512,7 +516,15 @@ Partial Public Class form1
         ' ReDim without Preserve clears stratum and sizes it for items 1 to M.
         ReDim stratum(M)
 
-        If RadioButton81.Checked = False Then ipsize = CType(TextBox11.Text, Integer)
+        If RadioButton81.Checked = False Then
+            Try
+                ipsize = CType(TextBox11.Text, Integer)
+            Catch ex As Exception
+                getVariableError = True
+                MessageBox.Show("Invalid input (item pocket size). Process aborted.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End Try
+        End If
 
     End Sub
 

@@ -165,9 +165,10 @@ Partial Public Class form1
         Dim aryStr(3) As String
 
         Try
-            ' Accepted range is 1 to 99,999,999. Error 13, a type mismatch from non-numeric
-            ' text, is caught as "not specified".
-            If CInt(TextBox_n.Text) > 99999999 Or CInt(TextBox_n.Text) <= 0 Then
+            ' Accepted range is 1 to 99,999,999. The upper bound is checked as a Double first, so
+            ' a count too large for an Integer is refused here rather than overflowing. Error 13,
+            ' a type mismatch from non-numeric text, is caught as "not specified".
+            If CDbl(TextBox_n.Text) > 99999999 OrElse CInt(TextBox_n.Text) <= 0 Then
                 MessageBox.Show("The number of examinees should be between 1 and 99,999,999", "ERROR")
                 Exit Sub
             End If
@@ -744,7 +745,7 @@ continueLike:
             ComboBox4.Enabled = True
             ComboBox5.Enabled = True
         End If
-        If ComboBox3.Text = "Non-parametric" Then
+        If ComboBox3.Text.ToUpper = "NON-PARAMETRIC" Then
             TextBox7.Enabled = False
             TextBox6.Enabled = False
             TextBox1.Enabled = False

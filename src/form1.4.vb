@@ -23,11 +23,10 @@ Partial Public Class form1
         ' Fresh build: every per-item array is reallocated below, so the previous pool is lost.
         If Me.CheckBox2.Checked = False Then
             Try
-                ' The filter catches only error 13, a conversion failure such as empty or
-                ' non-numeric text. A count too large for Integer raises a different error, which
-                ' is not handled here.
+                ' The filter catches error 13, a conversion failure such as empty or non-numeric
+                ' text, and error 6, a count too large for Integer.
                 m = CInt(TextBox_m.Text)
-            Catch ex As Exception When Err.Number = 13
+            Catch ex As Exception When Err.Number = 13 Or Err.Number = 6
                 MessageBox.Show("Please specify the number of items first", "Error")
                 Exit Sub
             End Try
@@ -524,8 +523,16 @@ Partial Public Class form1
             Try
                 ' In this mode TextBox_m holds the number of items to add, not the pool size.
                 il = CInt(TextBox_m.Text)
-            Catch ex As Exception When Err.Number = 13
+            Catch ex As Exception When Err.Number = 13 Or Err.Number = 6
                 MessageBox.Show("Please specify the number of items first", "Error")
+                Exit Sub
+            End Try
+            Try
+                ' As in a fresh build, the content ID that the 3PLM listing gives each new item
+                ' must convert before the window is disabled.
+                id = CInt(Me.TextBox13.Text)
+            Catch ex As Exception When Err.Number = 13
+                MessageBox.Show("The content ID must be an integer between 1 and 999", "Error")
                 Exit Sub
             End Try
 
@@ -824,7 +831,7 @@ Partial Public Class form1
                 End If
             End If
 
-            For m1 = 1 To m
+            For m1 = 1 To m + il
                 If model(m1) = "1PLM" Or model(m1) = "2PLM" Or model(m1) = "3PLM" Then
                     difabc(0, m1) = a(m1, 1)
                     difabc(1, m1) = b(m1, 1)
@@ -858,8 +865,8 @@ Partial Public Class form1
             If Me.ComboBox3.Text = "3PLM" Then
                 For m1 = 1 + m To m + il
                     itemID(m1) = CStr(m1)
-                    ' The content ID is applied to every new item. A non-integer TextBox13 fails
-                    ' here after the UI has been disabled.
+                    ' The content ID is applied to every new item. It was checked before the UI
+                    ' was disabled.
                     cont(m1) = CInt(Me.TextBox13.Text)
                     parlines(m1) = m1 & CHR(9) & cont(m1) & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9) & Format(a(m1, 1), "#0.000") & CHR(9) & Format(b(m1, 1), "#0.000") & CHR(9) & Format(c(m1, 1), "#0.000") & CHR(9)
                     ToolStripProgressBar3.Value = m1
@@ -896,7 +903,7 @@ Partial Public Class form1
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m + il)
                     Application.DoEvents()
-                    ItemBox.Items.Add(parlines(m1) & CHR(9))
+                    ItemBox.Items.Add(parlines(m1))
                 Next
             End If
 
@@ -912,7 +919,7 @@ Partial Public Class form1
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m + il)
                     Application.DoEvents()
-                    ItemBox.Items.Add(parlines(m1) & CHR(9))
+                    ItemBox.Items.Add(parlines(m1))
                 Next
             End If
 
@@ -929,7 +936,7 @@ Partial Public Class form1
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m + il)
                     Application.DoEvents()
-                    ItemBox.Items.Add(parlines(m1) & CHR(9))
+                    ItemBox.Items.Add(parlines(m1))
                 Next
             End If
 
@@ -948,7 +955,7 @@ Partial Public Class form1
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m + il)
                     Application.DoEvents()
-                    ItemBox.Items.Add(parlines(m1) & CHR(9))
+                    ItemBox.Items.Add(parlines(m1))
                 Next
             End If
 

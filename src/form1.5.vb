@@ -129,15 +129,15 @@ Partial Public Class form1
                         Case 3
                             Dim z1 As Single
                             z1 = a(k, 1) * ThetaGrid.Rows(September - 1).Cells(1).Value + a(k, 2) * ThetaGrid.Rows(September - 1).Cells(2).Value + a(k, 3) * ThetaGrid.Rows(September - 1).Cells(3).Value
-                            PTM(1) = c(k, 1) + (1 - c(k, 1)) * (Math.Exp(z1 - b(k, 1)) / (1 + Math.Exp(z1 - b(k, 1))))
+                            PTM(1) = c(k, 1) + (1 - c(k, 1)) * (Math.Exp(D * (z1 - b(k, 1))) / (1 + Math.Exp(D * (z1 - b(k, 1)))))
                         Case 4
                             Dim z2 As Single
                             z2 = a(k, 1) * ThetaGrid.Rows(September - 1).Cells(1).Value + a(k, 2) * ThetaGrid.Rows(September - 1).Cells(2).Value + a(k, 3) * ThetaGrid.Rows(September - 1).Cells(3).Value + a(k, 4) * ThetaGrid.Rows(September - 1).Cells(4).Value
-                            PTM(1) = c(k, 1) + (1 - c(k, 1)) * (Math.Exp(z2 - b(k, 1)) / (1 + Math.Exp(z2 - b(k, 1))))
+                            PTM(1) = c(k, 1) + (1 - c(k, 1)) * (Math.Exp(D * (z2 - b(k, 1))) / (1 + Math.Exp(D * (z2 - b(k, 1)))))
                         Case 5
                             Dim z3 As Single
                             z3 = a(k, 1) * ThetaGrid.Rows(September - 1).Cells(1).Value + a(k, 2) * ThetaGrid.Rows(September - 1).Cells(2).Value + a(k, 3) * ThetaGrid.Rows(September - 1).Cells(3).Value + a(k, 4) * ThetaGrid.Rows(September - 1).Cells(4).Value + a(k, 5) * ThetaGrid.Rows(September - 1).Cells(5).Value
-                            PTM(1) = c(k, 1) + (1 - c(k, 1)) * (Math.Exp(z3 - b(k, 1)) / (1 + Math.Exp(z3 - b(k, 1))))
+                            PTM(1) = c(k, 1) + (1 - c(k, 1)) * (Math.Exp(D * (z3 - b(k, 1))) / (1 + Math.Exp(D * (z3 - b(k, 1)))))
                         ' Only nDim 2 to 5 are handled. Any other value leaves mid-run: lines
                         ' already printed stay in file 33, the current person's line is lost, and
                         ' meanX and pValue are not computed.
@@ -186,15 +186,16 @@ Partial Public Class form1
                     'prepare cumulative probability and loop variables
                     FF5 = 0
                     b(k, 0) = 0
-                    ' Category 0 has logit 0, so its weight is e^0 = 1. Each other category uses
-                    ' its own b + c, with no running sum as in PCM and GPCM.
+                    ' Category 0 has logit 0, so its weight is e^0 = 1. Each other category adds
+                    ' its step D * (theta - b - c) to the running sum, as in PCM and GPCM, with
+                    ' the one location b(k, 1).
                     For I As Integer = 0 To CDbl(cate(k)) - 1
                         If (I = 0) Then
                             PP1(I) = 1
                             PP2(I) = 0
                         Else
                             PP1(I) = 1.0 / (1.0 + Math.Exp(-D * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, I) - c(k, I))))
-                            PP2(I) = D * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, I) - c(k, I))
+                            PP2(I) = D * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, 1) - c(k, I)) + PP2(I - 1)
                         End If
                         PP3(I) = Math.Exp(PP2(I))
                         FF5 = FF5 + PP3(I)

@@ -31,6 +31,9 @@ Partial Public Class form1
             ' A blank line ends the read, and n counts only the rows before it.
             If x = "" Then Exit Do
             n += 1
+            ' Cleared for each line, so θ cells a line leaves empty do not keep the previous
+            ' line's values.
+            ReDim rines(5)
             lines = x.Split(vbTab)
             length = lines.Length
 
@@ -323,8 +326,8 @@ Partial Public Class form1
             Exit Sub
         End If
         ' The item file takes TextBox4's folder and name with its extension replaced, so
-        ' "runs\study.txt" gives "runs\study.wgi".
-        item_filename = Path.GetDirectoryName(TextBox4.Text) & "\" & Path.GetFileNameWithoutExtension(TextBox4.Text) & ".wgi"
+        ' "runs\study.txt" gives "runs\study.wgix", the extended layout that parlines holds.
+        item_filename = Path.GetDirectoryName(TextBox4.Text) & "\" & Path.GetFileNameWithoutExtension(TextBox4.Text) & ".wgix"
         FileOpen(22, item_filename, OpenMode.Output)
         For i As Integer = 1 To m
             PrintLine(22, parlines(i))

@@ -30,6 +30,10 @@ Public Class FileMenuTests
     <Fact>
     Sub ImportsParscaleItemsThatThenPlotAndRun()
         Dim f = NewRun(5, 10)
+        ' A file whose counts do not parse is refused and leaves the next import working.
+        Dim broken = Path.Combine(TempFolder(), "broken.par")
+        File.WriteAllLines(broken, {"PARSCALE", "", "        " & "    x"})
+        Assert.Equal({"Open", "ERROR"}, Dismissing(Sub() f.ToolStripMenuItem2.PerformClick(), broken))
         Dim par = Path.Combine(TempFolder(), "items.par")
         File.WriteAllLines(par, {
             "PARSCALE", "", "        " & "    2" & "    4" & "    1",

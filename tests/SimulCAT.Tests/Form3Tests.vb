@@ -25,6 +25,55 @@ Public Class Form3Tests
         Dim jpg = Path.Combine(TempFolder(), "plot.jpg")
         Dismissing(Sub() plot.Button1.PerformClick(), jpg)
         Assert.Equal(&HFF, File.ReadAllBytes(jpg)(0))
+        ' An axis top is the next step at the maximum's order of magnitude.
+        Assert.Equal({300, 500, 1000}, {270, 420, 950}.Select(Function(x) CInt(plot.ComputeMaxYaxis(x))))
+    End Sub
+
+    Private Shared Function Picture(plot As SimulCAT.Form3) As Byte()
+        Using stream As New MemoryStream()
+            plot.PictureBox1.Image.Save(stream, Drawing.Imaging.ImageFormat.Png)
+            Return stream.ToArray()
+        End Using
+    End Function
+
+    <Fact>
+    Sub PartialCreditInformationMatchesTheGeneralizedItemWithSlopeOne()
+        Dim plot = PoolAndPlot(2)
+        Dim f = SimulCAT.My.MyProject.Forms.form1
+        f.model(1) = "PCM" : f.model(2) = "GPCM" : f.a(2, 1) = 1
+        For i = 1 To 2
+            f.cate(i) = "3" : f.b(i, 1) = -1 : f.b(i, 2) = 1
+        Next
+        plot.CheckBox3.Checked = False
+        plot.RadioButton2.Checked = True
+        plot.DomainUpDown1.SelectedIndex = 1
+        Dim generalized = Picture(plot)
+        plot.DomainUpDown1.SelectedIndex = 0
+        Assert.Equal(generalized, Picture(plot))
+    End Sub
+
+    <Fact>
+    Sub NonParametricAndMultidimensionalItemsOpenInTheEditor()
+        Dim f = NewRun(1, 3)
+        Dim wgi = Path.Combine(TempFolder(), "kinds.wgi")
+        File.WriteAllLines(wgi, {"1" & vbTab & "3PLM" & vbTab & "2" & vbTab & "1" & vbTab & "0" & vbTab & "0.2", "2" & vbTab & "NON" & vbTab & "3", "3" & vbTab & "MC3PLM" & vbTab & "2"})
+        Dismissing(Sub() f.ToolStripMenuItem6.PerformClick(), wgi)
+        f.non(2, 1) = 0.2 : f.non(2, 2) = 0.5 : f.non(2, 3) = 0.8
+        f.a(3, 1) = 1.25 : f.b(3, 1) = 0.5 : f.c(3, 1) = 0.1
+        Dim plot = SimulCAT.My.MyProject.Forms.Form3
+        plot.Show()
+        plot.DomainUpDown1.SelectedIndex = 1
+        Assert.Equal("NON-parametric", plot.ComboBox1.Text)
+        Assert.Equal("0.200,0.500,0.800", plot.TextBox5.Text)
+        plot.TextBox5.Text = "0.1,0.5,0.9"
+        plot.Button4.PerformClick()
+        Assert.Equal({0.1F, 0.5F, 0.9F}, {f.non(2, 1), f.non(2, 2), f.non(2, 3)})
+        plot.DomainUpDown1.SelectedIndex = 2
+        Assert.Equal("MC3PLM", plot.ComboBox1.Text)
+        Assert.Equal({"1.250", "0.500", "0.100"}, {plot.TextBox3.Text, plot.TextBox4.Text, plot.TextBox5.Text})
+        plot.TextBox4.Text = "-0.5"
+        plot.Button4.PerformClick()
+        Assert.Equal(-0.5F, f.b(3, 1))
     End Sub
 
     <Fact>

@@ -107,6 +107,16 @@ Public Class ModelTests
     End Sub
 
     <Fact>
+    Sub ASummedScoreBelowTheGuessingFloorEndsTheSearch()
+        ' Three items with c 0.2 never score below 0.6 in all, so a score of 0 (0.4 in the search)
+        ' or 0.3 is never reached.
+        Dim items = Enumerable.Range(1, 3).Select(Function(i) New Item("G" & i, "1", "3PLM", 1.702F, "1", "0", "0.2")).ToList()
+        Dim search = Threading.Tasks.Task.Run(Function() {CDbl(DorreNia.FindTheta4SummedScore_CSM(items, 0, 2)), CDbl(DorreNia.FindTheta4SummedScore_CT(items, 0.3F, 2))})
+        Assert.True(search.Wait(30000))
+        Assert.All(search.Result, Sub(theta) Assert.InRange(theta, -9.1, -9))
+    End Sub
+
+    <Fact>
     Sub MaximumLikelihoodAndModalEstimates()
         Dim items = Enumerable.Range(1, 3).Select(Function(i) New Item("M" & i, "1", "3PLM", 1, "1", "0", "0")).ToList()
         ' Two of three equal items right: P = 2/3, so theta = ln 2 / D.

@@ -163,6 +163,17 @@ Public Class RunTests
     End Function
 
     <Fact>
+    Sub AnUnreadableKliConstantOrPocketSizeEndsTheRun()
+        Dim f = FixedLengthRun(6, 20, 3)
+        f.RadioButton18.Checked = True : f.TextBox15.Text = "x"
+        Assert.Equal({"Error"}, Run(f))
+        f.RadioButton11.Checked = True
+        f.RadioButton82.Checked = True : f.TextBox11.Text = "x"
+        Assert.Equal({"Error"}, Run(f))
+        Assert.True(f.TabControl1.Enabled And f.MenuStrip1.Enabled)
+    End Sub
+
+    <Fact>
     Sub AMissingUsageFileEndsTheRunAndTheNextRunWorks()
         Dim f = FixedLengthRun(6, 20, 3)
         f.CheckBox6.Checked = True : f.TextBox17.Text = Path.Combine(TempFolder(), "none.scu")

@@ -27,6 +27,22 @@ Public Class StepOneTests
         Dim f = NewMainForm()
         Assert.Equal({"Error"}, Generate(f, f.RadioButton5, "2", "-2"))
         Assert.Equal(0, f.ThetaGrid.Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
+        ' Counts too large for an Integer are refused as well.
+        f.TextBox_n.Text = "5000000000"
+        Assert.Equal({"ERROR"}, Dismissing(Sub() f.Button5.PerformClick()))
+        Assert.True(f.TabControl1.Enabled)
+        f.TextBox_m.Text = "5000000000"
+        Assert.Equal({"Error"}, Dismissing(Sub() f.RedButton()))
+    End Sub
+
+    <Fact>
+    Sub NonParametricModelAsksForAFile()
+        Dim f = NewMainForm()
+        f.ComboBox1.Text = "2"
+        CallPrivate(f, "ComboBox1_SelectedIndexChanged", f.ComboBox1, EventArgs.Empty)
+        f.ComboBox3.SelectedItem = "NON-parametric"
+        Assert.Single(Dismissing(Sub() CallPrivate(f, "ComboBox3_SelectedIndexChanged", f.ComboBox3, EventArgs.Empty)))
+        Assert.False(f.TextBox1.Enabled Or f.ComboBox5.Enabled)
     End Sub
 
     <Fact>
@@ -41,6 +57,10 @@ Public Class StepOneTests
         Assert.Equal(40, f.m)
         Assert.Equal(40, f.ItemBox.Items.Count)
         Assert.True(f.a(40, 1) >= 0.5 And f.a(40, 1) < 1.5)
+        f.TextBox13.Text = ""
+        Assert.Equal({"Error"}, Dismissing(Sub() f.RedButton()))
+        Assert.Equal(40, f.m)
+        Assert.True(f.TabControl1.Enabled)
     End Sub
 
     <Fact>
@@ -79,6 +99,13 @@ Public Class StepOneTests
         Assert.Equal({"1PLM", "1PLM"}, f.model.Skip(1))
         Assert.Equal({"2", "3"}, f.cont.Skip(1))
         Assert.Equal({-1.25F, 0.75F}, {f.b(1, 1), f.b(2, 1)})
+        ' The copy saved beside a run's output reloads the same way.
+        f.TextBox4.Text = Path.Combine(folder, "study.SCA")
+        CallPrivate(f, "saveItemParameters_syntax")
+        Assert.True(File.Exists(Path.Combine(folder, "study.wgix")))
+        f.b(1, 1) = 0
+        Dismissing(Sub() f.ToolStripMenuItem6.PerformClick(), Path.Combine(folder, "study.wgix"))
+        Assert.Equal({-1.25F, 0.75F}, {f.b(1, 1), f.b(2, 1)})
     End Sub
 
     <Fact>
@@ -90,6 +117,14 @@ Public Class StepOneTests
         Dim shown = Dismissing(Sub() f.ThetaGrid.Rows(1).Cells(1).Value = "abc")
         Assert.Contains("Warning!", shown)
         Assert.Equal("0", f.ThetaGrid.Rows(1).Cells(1).Value)
+        ' A right double-click removes the current row, and leaves the blank new row alone.
+        Dim rightClick As New MouseEventArgs(MouseButtons.Right, 2, 0, 0, 0)
+        f.ThetaGrid.CurrentCell = f.ThetaGrid.Rows(f.ThetaGrid.NewRowIndex).Cells(1)
+        CallPrivate(f, "Form1_MouseUp", f.ThetaGrid, rightClick)
+        Assert.Equal(4, f.n)
+        f.ThetaGrid.CurrentCell = f.ThetaGrid.Rows(0).Cells(1)
+        CallPrivate(f, "Form1_MouseUp", f.ThetaGrid, rightClick)
+        Assert.Equal(3, f.n)
     End Sub
 
     <Fact>
@@ -113,6 +148,15 @@ Public Class StepOneTests
         Dim jpg = Path.Combine(folder, "plot.jpg")
         Dismissing(Sub() CallPrivate(plot, "Button1_Click", plot, EventArgs.Empty), jpg)
         Assert.Equal(&HFF, File.ReadAllBytes(jpg)(0))
+        ' Reversed or equal bounds and a count of intervals below one fall back to the defaults.
+        plot.RadioButton1.Checked = True
+        For Each entry In {("2", "-2", "12"), ("1", "1", "12"), ("-3", "3", "0")}
+            plot.TextBox1.Text = entry.Item1 : plot.TextBox2.Text = entry.Item2 : plot.TextBox3.Text = entry.Item3
+            Assert.Equal({"Error"}, Dismissing(Sub() CallPrivate(plot, "Input_TextChanged", plot.TextBox1, EventArgs.Empty)))
+            Assert.StartsWith("# < -3.00", plot.Label5.Text)
+            Assert.StartsWith("# >= 3.00", plot.Label6.Text)
+            Assert.Equal("12", plot.TextBox3.Text)
+        Next
     End Sub
 
     <Fact>
