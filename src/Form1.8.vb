@@ -32,7 +32,9 @@ Partial Public Class form1
         Dim UI(1, m) As Single 'used for ranking items in descending order
         Dim maxVal(1) As Single
         maxVal(0) = 0
-        maxVal(1) = 0
+        ' -999 lies below any score, even one that progressive weighting past the projected
+        ' length turns negative, so the first eligible item always replaces it.
+        maxVal(1) = -999
         Dim countMI As Integer = 0 'store number of MI
         ' -99999 means that no item has been picked yet, and the progressive draws below loop
         ' until this value changes.
@@ -80,8 +82,7 @@ Partial Public Class form1
                             UI(1, countMI) = (1 - exposureWeight) * r + exposureWeight * currentInfo * exposureAdj
                             UI(0, countMI) = h
 
-                            ' The strict > keeps the first item among ties. maxVal starts at 0
-                            ' here, so only scores above 0 can replace it.
+                            ' The strict > keeps the first item among ties.
                             If UI(1, countMI) > maxVal(1) Then
                                 maxVal(1) = UI(1, countMI)
                                 maxVal(0) = h
