@@ -5,7 +5,7 @@ Partial Public Class form1
 
     'READINABILITY: Participant data
     Private Sub readinability(ByVal wga As String)
-        Dim rines(5) As String '-> reading data
+        Dim row(5) As String '-> reading data
         Dim x As String
         ' Starting at five creates every θ column. The columns beyond the detected dimension count
         ' are removed once all rows are read.
@@ -33,17 +33,17 @@ Partial Public Class form1
             n += 1
             ' Cleared for each line, so θ cells a line leaves empty do not keep the previous
             ' line's values.
-            ReDim rines(5)
+            ReDim row(5)
             lines = x.Split(vbTab)
             length = lines.Length
 
-            rines(1) = lines(1)
-            rines(0) = lines(0)
+            row(1) = lines(1)
+            row(0) = lines(0)
 
             ' A line with only an ID and one value is one-dimensional. CSng rejects a non-numeric
             ' value before it is stored as text.
             If length <> 2 Then
-                rines(2) = CSng(lines(2))
+                row(2) = CSng(lines(2))
                 nDim = 2
 
                 Select Case length
@@ -51,39 +51,39 @@ Partial Public Class form1
                         ' An empty field stops the count, so the dimensions in use must be filled
                         ' from the left without gaps.
                         If lines(3) <> "" Then
-                            rines(3) = CSng(lines(3))
+                            row(3) = CSng(lines(3))
                             nDim = 3
                             If lines(4) <> "" Then
-                                rines(4) = CSng(lines(4))
+                                row(4) = CSng(lines(4))
                                 nDim = 4
                                 If lines(5) <> "" Then
-                                    rines(5) = CSng(lines(5))
+                                    row(5) = CSng(lines(5))
                                     nDim = 5
                                 End If
                             End If
                         End If
-                        rines(2) = CSng(lines(2))
+                        row(2) = CSng(lines(2))
                     Case 5
                         If lines(3) <> "" Then
-                            rines(3) = CSng(lines(3))
+                            row(3) = CSng(lines(3))
                             nDim = 3
                             If lines(4) <> "" Then
-                                rines(4) = CSng(lines(4))
+                                row(4) = CSng(lines(4))
                                 nDim = 4
                             End If
                         End If
-                        rines(2) = CSng(lines(2))
+                        row(2) = CSng(lines(2))
                     Case 4
                         If lines(3) <> "" Then
-                            rines(3) = CSng(lines(3))
+                            row(3) = CSng(lines(3))
                             nDim = 3
                         End If
-                        rines(2) = CSng(lines(2))
+                        row(2) = CSng(lines(2))
                 End Select
             Else
                 nDim = 1
             End If
-            ThetaGrid.Rows.Add(rines)
+            ThetaGrid.Rows.Add(row)
         Loop
         ' nDim is reset on every line, so the last line read decides how many θ columns are kept.
         If nDim = 1 Then
@@ -113,8 +113,8 @@ Partial Public Class form1
         ToolStripStatusLabel15.Text = "Ready"
     End Sub
     Private Sub readinitem(ByVal wgi)
-        Dim rines As String
-        Dim GRADINGwgix As Boolean = False
+        Dim line As String
+        Dim extendedLayout As Boolean = False
         Dim lines() As String
         Dim x As String
         Try
@@ -123,7 +123,7 @@ Partial Public Class form1
             ' cont and model, category and parameters each sit one field further right. A path
             ' shorter than four characters makes Substring throw, which lands in the Catch below.
             If (wgi.ToString.ToLower.Substring(wgi.ToString.Length - 4, 4)) = "wgix" Then
-                GRADINGwgix = True
+                extendedLayout = True
             End If
             ' The first pass only counts lines up to the first blank line, so the arrays can be
             ' sized before the second pass reads exactly m lines. Anything after a blank line is
@@ -132,8 +132,8 @@ Partial Public Class form1
             m = 0
             Do While Not EOF(2)
                 m = m + 1
-                rines = LineInput(2)
-                If rines = "" Then
+                line = LineInput(2)
+                If line = "" Then
                     m = m - 1
                     Exit Do
                 End If
@@ -156,7 +156,7 @@ Partial Public Class form1
                 x = parlines(r)
                 lines = x.Split(vbTab)
                 itemID(r) = lines(0)
-                If GRADINGwgix = True Then
+                If extendedLayout = True Then
                     model(r) = lines(2).ToUpper
                     cate(r) = lines(3).ToUpper
                 Else
@@ -166,7 +166,7 @@ Partial Public Class form1
                 ' A model other than 1PLM, 2PLM or 3PLM matches none of these blocks and leaves
                 ' cont, a, b and c at their ReDim value of zero.
                 If model(r).ToString.ToUpper = "1PLM" Then
-                    If GRADINGwgix = True Then
+                    If extendedLayout = True Then
                         cont(r) = CInt(lines(1))
                         a(r, 1) = 1
                         ' A saved pool lists 1PLM items in the 3PLM layout (a 1.000, b, c 0.000).
@@ -180,7 +180,7 @@ Partial Public Class form1
                     End If
                 End If
                 If model(r).ToString.ToUpper = "2PLM" Then
-                    If GRADINGwgix = True Then
+                    If extendedLayout = True Then
                         cont(r) = CInt(lines(1))
                         a(r, 1) = CSng(lines(4))
                         b(r, 1) = CSng(lines(5))
@@ -193,7 +193,7 @@ Partial Public Class form1
                     End If
                 End If
                 If model(r).ToString.ToUpper = "3PLM" Then
-                    If GRADINGwgix = True Then
+                    If extendedLayout = True Then
                         cont(r) = CInt(lines(1))
                         a(r, 1) = CSng(lines(4))
                         b(r, 1) = CSng(lines(5))
@@ -273,7 +273,7 @@ Partial Public Class form1
     End Sub
     Private Sub ExamineeDataToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs) Handles ToolStripMenuItem10.Click
         Dim result As DialogResult
-        Dim rines As Object
+        Dim line As Object
         SaveFileDialog2.Filter = "WinGen Examinee Data Files (*.wge)|*.wge|All Files (*.*)|*.*"
         result = SaveFileDialog2.ShowDialog()
         If result <> Windows.Forms.DialogResult.OK Then Return
@@ -287,13 +287,13 @@ Partial Public Class form1
         ' Cell 0 is the ID and cells 1 through nDim are θ1 to θnDim, matching the tab-separated
         ' layout that readinability reads.
         For r As Integer = 0 To n - 1
-            rines = ThetaGrid.Rows(r).Cells(0).Value & vbTab & ThetaGrid.Rows(r).Cells(1).Value
+            line = ThetaGrid.Rows(r).Cells(0).Value & vbTab & ThetaGrid.Rows(r).Cells(1).Value
             If nDim >= 2 Then
                 For s As Integer = 2 To nDim
-                    rines += vbTab & ThetaGrid.Rows(r).Cells(s).Value
+                    line += vbTab & ThetaGrid.Rows(r).Cells(s).Value
                 Next
             End If
-            PrintLine(11, rines)
+            PrintLine(11, line)
             ' r / 5000 equals its rounded value only when r is a multiple of 5000, so r = 0, 5000
             ' and 10000 update the display. Files of 10000 rows or fewer update on every row.
             If r / 5000 = CInt(r / 5000) Or n <= 10000 Then

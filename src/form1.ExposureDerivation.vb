@@ -197,17 +197,17 @@ Partial Public Class form1
                     Dim uptodateSEEintP_cur(nPerSlot, nItemPresentation), uptodateSEEintP_tru(nPerSlot, nItemPresentation) As Single
                     Dim uptodateTIFintP(nPerSlot, nItemPresentation) As Single
 
-                    Dim lc(nPerSlot, m) As Boolean
+                    Dim itemAdministered(nPerSlot, m) As Boolean
                     Dim lastItemIndicator(nPerSlot) As Integer
                     lastItemIndicator.Initialize()
 
                     ' The last slot can be short. Example: n = 1000 and nPerSlot = 300 leave 100
                     ' examinees for the fourth slot.
-                    Dim emn As Integer = n - nSubtotal
+                    Dim examineesLeft As Integer = n - nSubtotal
                     Dim examineePerSlot As Integer = 0
 
-                    If emn < nPerSlot Then
-                        examineePerSlot = emn
+                    If examineesLeft < nPerSlot Then
+                        examineePerSlot = examineesLeft
                     Else
                         examineePerSlot = nPerSlot
                     End If
@@ -216,18 +216,18 @@ Partial Public Class form1
                     For q As Integer = 1 To nItemPresentation
                         For t2 As Integer = 1 To examineePerSlot
 
-                            Dim irtid As Integer = 0
+                            Dim examineeNum As Integer = 0
 
                             ' At q = 1 nSubtotal has not yet been raised for this examinee; at
                             ' later positions it already counts the whole slot. Example: 300 done
                             ' before the slot, 300 in it, t2 = 5 gives 305 both times.
                             If q = 1 Then
-                                irtid = nSubtotal + 1
+                                examineeNum = nSubtotal + 1
                             Else
-                                irtid = nSubtotal - examineePerSlot + t2
+                                examineeNum = nSubtotal - examineePerSlot + t2
                             End If
 
-                            Dim contentArea As Integer = DetermineContentArea(lc, t2, q)
+                            Dim contentArea As Integer = DetermineContentArea(itemAdministered, t2, q)
 
                             If RadioButton26.Checked = True Then nUpToDate = nSubtotal
 
@@ -264,15 +264,15 @@ Partial Public Class form1
 
                                 If RadioButton26.Checked = True Then
                                     '### full bank ###
-                                    itembank_presented = SelectItem(t2, q, contentArea, uptodatethetaintP(t2, q - 1), lc, countItemUsage, uptodateresp, nSubtotal)
+                                    itembank_presented = SelectItem(t2, q, contentArea, uptodatethetaintP(t2, q - 1), itemAdministered, countItemUsage, uptodateresp, nSubtotal)
 
                                 ElseIf RadioButton27.Checked = True Then
                                     '### at least once ###
-                                    itembank_presented = SelectItem(t2, q, contentArea, uptodatethetaintP(t2, q - 1), lc, countItemUsage_Intentional, uptodateresp, nSubtotal)
+                                    itembank_presented = SelectItem(t2, q, contentArea, uptodatethetaintP(t2, q - 1), itemAdministered, countItemUsage_Intentional, uptodateresp, nSubtotal)
 
                                 ElseIf RadioButton28.Checked = True Then
                                     '### all previous day ###
-                                    itembank_presented = SelectItem(t2, q, contentArea, uptodatethetaintP(t2, q - 1), lc, countExceed, uptodateresp, nSubtotal)
+                                    itembank_presented = SelectItem(t2, q, contentArea, uptodatethetaintP(t2, q - 1), itemAdministered, countExceed, uptodateresp, nSubtotal)
 
                                 End If
 
@@ -281,12 +281,12 @@ Partial Public Class form1
                                 ' file is written for this iteration.
                                 If itembank_presented = -99999 Then
 
-                                    Dim message As String = "No eligible item available for " & irtid & "th examinee" _
+                                    Dim message As String = "No eligible item available for " & examineeNum & "th examinee" _
                                                             & " at " & q & "th item administration. SimulCAT stopped processing."
 
                                     MessageBox.Show(message)
 
-                                    TextBox100.AppendText("[" & DateTime.Now & "] No eligible item available for " & irtid & "th examinee" _
+                                    TextBox100.AppendText("[" & DateTime.Now & "] No eligible item available for " & examineeNum & "th examinee" _
                                                           & " at " & q & "th item administration. SimulCAT stopped processing." &
                                                           "No items available in the content area " & contentArea & "." & vbCrLf)
                                     FileClose(1)
@@ -298,7 +298,7 @@ Partial Public Class form1
                                 End If
 
                                 ' Marks the item as taken by this examinee in this slot.
-                                lc(t2, itembank_presented) = True
+                                itemAdministered(t2, itembank_presented) = True
                                 countItemUsage(itembank_presented) += 1
                                 ' A retireCriterion of 0 turns retirement off. Otherwise
                                 ' countRetired records the day number (numAdministeredExaminee) on
@@ -315,15 +315,15 @@ Partial Public Class form1
                                 ' number is at most nDIFgroup.
                                 If CheckBox4.Checked And CheckBox401.Checked = False Then do_Est = True
                                 If CheckBox4.Checked And CheckBox401.Checked = True Then
-                                    If nDIFgroup >= irtid Then do_Est = True
+                                    If nDIFgroup >= examineeNum Then do_Est = True
                                 End If
 
                                 ' The true theta from ThetaGrid column 1 drives the simulated
                                 ' response.
-                                pastTheta = ThetaGrid.Rows(irtid - 1).Cells(1).Value
+                                pastTheta = ThetaGrid.Rows(examineeNum - 1).Cells(1).Value
                                 ' CMM counts the administration in the interval of the examinee's
                                 ' true theta, as numPerInterval counts the examinees.
-                                If exposureControlMethod = 4 Then areaExam(itembank_presented, examineeInterval(irtid)) += 1
+                                If exposureControlMethod = 4 Then areaExam(itembank_presented, examineeInterval(examineeNum)) += 1
 
                                 If do_Est = False Then do_Est = False
 
@@ -361,22 +361,22 @@ Partial Public Class form1
                                 If RadioButton81.Checked = True Or RadioButton84.Checked = True Or nItemPresentation = q Then
                                     '### estimation in the full pocket cell or partial pocket cell + last item of the examinee
                                     Select Case estimationMethod
-                                        Case 1 'ML
+                                        Case EST_METHOD.ML
                                             Dim pests() As Single
                                             pests = MLE(uptodateresp, t2, q, uptodatethetaintP(t2, 0))
                                             p_theta = pests(0)
                                             p_sem = pests(1)
-                                        Case 11 'MLF
+                                        Case EST_METHOD.MLF
                                             Dim pests() As Single
                                             pests = MLEF(uptodateresp, t2, q, uptodatethetaintP(t2, 0))
                                             p_theta = pests(0)
                                             p_sem = pests(1)
-                                        Case 2 'MAP
+                                        Case EST_METHOD.MAP
                                             Dim pests() As Single
                                             pests = MAP(uptodateresp, t2, q, uptodatethetaintP(t2, 0))
                                             p_theta = pests(0)
                                             p_sem = pests(1)
-                                        Case 3 'EAP
+                                        Case EST_METHOD.EAP
                                             Dim pests() As Single
                                             pests = EAP(uptodateresp, t2, q, uptodatethetaintP(t2, 0))
                                             p_theta = pests(0)
@@ -385,22 +385,22 @@ Partial Public Class form1
                                 Else
                                     '### above + examinee's last item
                                     Select Case estimationMethod
-                                        Case 1 'ML
+                                        Case EST_METHOD.ML
                                             Dim pests() As Single
                                             pests = MLE_IP(uptodateresp, areaExam_nq, t2, q, uptodatethetaintP(t2, 0))
                                             p_theta = pests(0)
                                             p_sem = pests(1)
-                                        Case 11 'MLF
+                                        Case EST_METHOD.MLF
                                             Dim pests() As Single
                                             pests = MLEF_IP(uptodateresp, areaExam_nq, t2, q, uptodatethetaintP(t2, 0))
                                             p_theta = pests(0)
                                             p_sem = pests(1)
-                                        Case 2 'MAP
+                                        Case EST_METHOD.MAP
                                             Dim pests() As Single
                                             pests = MAP_IP(uptodateresp, areaExam_nq, t2, q, uptodatethetaintP(t2, 0))
                                             p_theta = pests(0)
                                             p_sem = pests(1)
-                                        Case 3 'EAP
+                                        Case EST_METHOD.EAP
                                             Dim pests() As Single
                                             pests = EAP_IP(uptodateresp, areaExam_nq, t2, q, uptodatethetaintP(t2, 0))
                                             p_theta = pests(0)
@@ -505,9 +505,9 @@ Partial Public Class form1
                                             If uptodatethetaintP(t2, q) < thetaLowerBound Then uptodatethetaintP(t2, q) = thetaLowerBound
                                         End If
 
-                                        Dim anotherEstimate_temP() As Single = ComputeTIF_SEE(uptodateresp, t2, q, uptodatethetaintP(t2, q))
-                                        uptodateTIFintP(t2, q) = anotherEstimate_temP(0)
-                                        uptodateSEEintP(t2, q) = anotherEstimate_temP(1)
+                                        Dim anotherEstimate_temp() As Single = ComputeTIF_SEE(uptodateresp, t2, q, uptodatethetaintP(t2, q))
+                                        uptodateTIFintP(t2, q) = anotherEstimate_temp(0)
+                                        uptodateSEEintP(t2, q) = anotherEstimate_temp(1)
                                         If CheckBox95.Checked Then
                                             Dim tmpse() As Single = ComputeTIF_SEE(uptodateresp, t2, q, pastTheta)
                                             uptodateSEEintP_tru(t2, q) = tmpse(0)
@@ -560,7 +560,6 @@ Partial Public Class form1
                     '## Sympson & Hetter's method
                     Dim k_addition As Integer = 0
                     Dim over As Single = 0.0
-                    Dim large_kadditon As Integer = 0
                     Dim up_max As Single = 0.0
                     Dim max_none As Single = 0
                     Dim item_max As Integer = 0
@@ -587,7 +586,6 @@ Partial Public Class form1
                         End If
                     Next
 
-                    large_kadditon += k_addition
                     nExceed += k_addition
 
                     over = over / (k_addition * (n * targetExp))
@@ -618,10 +616,9 @@ Partial Public Class form1
                     '### Target by location ###
                     TextBox100.AppendText("[" & DateTime.Now & "] After iteration " & mI & ", " & vbCrLf)
 
-                    Dim itemoverexposed As Integer() = New Integer(numInterval_CMM) {}
+                    Dim itemOverexposed As Integer() = New Integer(numInterval_CMM) {}
 
-                    Dim itemoverover As Single() = New Single(numInterval_CMM) {}
-                    Dim allitemoverexposed As Integer() = New Integer(numInterval_CMM) {}
+                    Dim itemOverOver As Single() = New Single(numInterval_CMM) {}
 
                     Dim max_item_res As Single() = New Single(numInterval_CMM) {}
 
@@ -651,7 +648,6 @@ Partial Public Class form1
 
                         nExceed += itemOverexposed(interval)
 
-                        allitemOverexposed(interval) += itemOverexposed(interval)
 
                         itemOverOver(interval) = itemOverOver(interval) / (itemOverexposed(interval) * (numPerInterval(interval) * targetExp))
                         TextBox100.AppendText("(Interval " & interval & ") " & itemOverexposed(interval) & " items exceeded the target exposure by " & Format(itemOverOver(interval) * 100, "0") & "% in average. Maximum observed exposure rate was " & Format(max_item_res(interval), "0.000") & " (Item " & max_item_index(interval) & ")." & vbCrLf)

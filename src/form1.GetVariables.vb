@@ -322,13 +322,13 @@ Partial Public Class form1
 
         'theta estimation method
         estimationMethod = 0
-        If RadioButton43.Checked = True Then estimationMethod = 1
-        If RadioButton46.Checked = True Then estimationMethod = 11
-        If RadioButton44.Checked = True Then estimationMethod = 2
-        If RadioButton45.Checked = True Then estimationMethod = 3
+        If RadioButton43.Checked = True Then estimationMethod = EST_METHOD.ML
+        If RadioButton46.Checked = True Then estimationMethod = EST_METHOD.MLF
+        If RadioButton44.Checked = True Then estimationMethod = EST_METHOD.MAP
+        If RadioButton45.Checked = True Then estimationMethod = EST_METHOD.EAP
 
         ' Only code 11 is assigned above, and it is the only code that reads fences here.
-        If estimationMethod = 11 Or estimationMethod = 12 Then
+        If estimationMethod = EST_METHOD.MLF Or estimationMethod = 12 Then
             Try
                 fence_low = -3.5
                 fence_up = 3.5
@@ -342,7 +342,7 @@ Partial Public Class form1
 
         End If
 
-        If estimationMethod = 2 Or estimationMethod = 3 Then
+        If estimationMethod = EST_METHOD.MAP Or estimationMethod = EST_METHOD.EAP Then
             Try
                 pMean = 0
                 pSD = 1

@@ -256,7 +256,7 @@ Partial Public Class form1
     Private Sub ComputePTBS()
         FileOpen(33, fullfilename + ".wgr", OpenMode.Input) ' open result file with examinee data
         FileOpen(44, fullfilename + ".wgd", OpenMode.Output) ' open descriptive stat file
-        Dim cvx(m), stdx(m), ikx(m) As Single
+        Dim cvx(m), stdx(m), itemSD(m) As Single
         cvx.Initialize()
         stdx.Initialize()
         Dim stdtotal As Single
@@ -303,11 +303,11 @@ Partial Public Class form1
         PrintLine(44, "=====================")
         For j = 1 To m
 
-            ikx(j) = Math.Sqrt(stdx(j) / (n - 1))
+            itemSD(j) = Math.Sqrt(stdx(j) / (n - 1))
             ' This is the point-biserial: covariance over the product of the two SDs. Covariance
             ' 0.1, total SD 2 and item SD 0.5 give 0.1. An item answered the same by everyone has
             ' SD 0, which prints Infinity or NaN.
-            ptbs(j) = (cvx(j) / (n - 1)) / (stdtotal * ikx(j))
+            ptbs(j) = (cvx(j) / (n - 1)) / (stdtotal * itemSD(j))
 
             wgline = CStr(j) + Chr(9) + Format(pValue(j), "0.000") + Chr(9) + Format(ptbs(j), "0.000")
 
@@ -327,11 +327,11 @@ Partial Public Class form1
     Private Sub ComputeDescriptTheta()
         Dim meanTheta As Single
         ' The last grid row is left out of the count.
-        Dim N4 As Single = ThetaGrid.RowCount - 1
-        'we will use N4 to handle data in TheGrid. This will allow us to remove numbers to the data
+        Dim numExaminees As Single = ThetaGrid.RowCount - 1
+        'we will use numExaminees to handle data in TheGrid. This will allow us to remove numbers to the data
         Dim SDTheta As Single
         'such as mean of 0, sd of 1 
-        For i As Integer = 0 To N4 - 1
+        For i As Integer = 0 To numExaminees - 1
 
             Dim value As String = ThetaGrid.Rows(i).Cells(1).Value
             Dim number As Single
@@ -347,18 +347,18 @@ Partial Public Class form1
             End Try
             meanTheta += CSng(value)
         Next
-        meanTheta /= N4 ' Ver 1.11 computes the mean
-        For i As Integer = 0 To N4 - 1
+        meanTheta /= numExaminees ' Ver 1.11 computes the mean
+        For i As Integer = 0 To numExaminees - 1
             Dim value As String = ThetaGrid.Rows(i).Cells(1).Value
 
             SDTheta += (value - meanTheta) ^ 2.0
         Next
-        ' N4 = 1 divides by zero, giving an SD of Infinity or NaN. N4 = 0 already makes the mean
+        ' numExaminees = 1 divides by zero, giving an SD of Infinity or NaN. numExaminees = 0 already makes the mean
         ' NaN.
-        SDTheta /= N4 - 1
+        SDTheta /= numExaminees - 1
 
         SDTheta = SDTheta ^ 0.5
-        Label21.Text = "N = " + Format(N4, "0")
+        Label21.Text = "N = " + Format(numExaminees, "0")
         Label35.Text = "Mean = " + Format(meanTheta, "0.000")
         Label36.Text = "SD = " + Format(SDTheta, "0.000")
     End Sub
@@ -384,7 +384,7 @@ Partial Public Class form1
     Private Function ComputeTIF_SEE(ByVal itemSet(,,) As Integer, ByVal i As Integer, ByVal k As Integer, ByVal theta As Single)
         Dim TInformation As Single
         Dim see As Single
-        Dim ikx() As Single
+        Dim result() As Single
         For h = 1 To k
             'a, b, and c parameter with PARSCALE's format
             'itemSet(0,i,k) - 0 means specific dimension 1.
@@ -400,8 +400,8 @@ Partial Public Class form1
         ' With k < 1 the information stays 0 and the SEE becomes Infinity.
         see = 1 / Math.Sqrt(TInformation)
         ' The result holds two values: index 0 is information and index 1 is SEE.
-        ikx = {TInformation, see}
-        Return ikx
+        result = {TInformation, see}
+        Return result
 
     End Function
 

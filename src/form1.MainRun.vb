@@ -170,9 +170,9 @@ Partial Public Class form1
             'second level: length - fixed length v.s. maximum length v.s. length based on termination rule(s)
 
             Dim pid As Integer
-            Dim ekc As Integer
+            Dim position As Integer
 
-            Dim ieKLG As New List(Of Person)
+            Dim persons As New List(Of Person)
 
             ' One pass is one day. totalTimeSlots counts days and is reported as the day, while
             ' slotTime counts slots across all days.
@@ -220,7 +220,7 @@ Partial Public Class form1
                     Dim theta(nPerSlot, m_adm), se(nPerSlot, m_adm) As Single
                     Dim nq(nPerSlot, m_adm) As Integer
                     Dim trueThetaSEE(nPerSlot, m_adm), trueTif_y(nPerSlot, m_adm), tif(nPerSlot, m_adm) As Single
-                    Dim eetable(nPerSlot, m) As Boolean
+                    Dim itemAdministered(nPerSlot, m) As Boolean
                     Dim terminate(nPerSlot) As Integer
                     Dim temp As Integer
 
@@ -268,12 +268,12 @@ Partial Public Class form1
                     ' Positions are the outer loop and examinees the inner one. Every examinee in
                     ' the slot gets item 1 before anyone gets item 2, so usage counts grow across
                     ' the whole slot at each position.
-                    For ekc = 1 To m_adm
+                    For position = 1 To m_adm
                         For pid = 1 To itemAdm
                             Dim examineeNum As Integer
 
                             examineeNum = 0
-                            If ekc = 1 Then
+                            If position = 1 Then
                                 ' At the first position n_exam has not yet been incremented for
                                 ' this examinee (that happens below), hence n_exam + 1. At later
                                 ' positions n_exam already counts the whole slot. Example: 300
@@ -287,7 +287,7 @@ Partial Public Class form1
                             '' get current content area information
                             Dim currentContentArea As Integer
                             Dim itemSeq As Integer
-                            currentContentArea = DetermineContentArea(eetable, pid, ekc)
+                            currentContentArea = DetermineContentArea(itemAdministered, pid, position)
 
                             If RadioButton26.Checked Then
                                 nUpToDate = n_exam
@@ -299,7 +299,7 @@ Partial Public Class form1
                             If terminate(pid) <= 0 Then
 
                                 ''get the initial theta estimate
-                                If ekc = 1 Then
+                                If position = 1 Then
                                     n_exam += 1
                                     If RadioButton41.Checked Then
                                         theta(pid, 0) = initialTheta
@@ -318,21 +318,21 @@ Partial Public Class form1
                                 End If
 
                                 '' SELECT ITEMS
-                                currentSE = se(pid, ekc - 1)
+                                currentSE = se(pid, position - 1)
                                 If RadioButton26.Checked Then
-                                    itemSeq = SelectItem(pid, ekc, currentContentArea, theta(pid, ekc - 1), eetable, itu, data, n_exam)
+                                    itemSeq = SelectItem(pid, position, currentContentArea, theta(pid, position - 1), itemAdministered, itu, data, n_exam)
                                 ElseIf RadioButton27.Checked Then
-                                    itemSeq = SelectItem(pid, ekc, currentContentArea, theta(pid, ekc - 1), eetable, itp, data, n_exam)
+                                    itemSeq = SelectItem(pid, position, currentContentArea, theta(pid, position - 1), itemAdministered, itp, data, n_exam)
                                 ElseIf RadioButton28.Checked Then
-                                    itemSeq = SelectItem(pid, ekc, currentContentArea, theta(pid, ekc - 1), eetable, ite, data, n_exam)
+                                    itemSeq = SelectItem(pid, position, currentContentArea, theta(pid, position - 1), itemAdministered, ite, data, n_exam)
                                 End If
 
                                 ' -99999 means nothing eligible remains; the whole run stops here.
                                 If itemSeq = -99999 Then '' if no further items are available for selection
                                     Dim errMess As String
-                                    errMess = "No eligible item available for " & examineeNum & "th examinee at " & ekc & "th item administration. SimulCAT stopped processing."
+                                    errMess = "No eligible item available for " & examineeNum & "th examinee at " & position & "th item administration. SimulCAT stopped processing."
                                     MessageBox.Show(errMess)
-                                    TextBox100.AppendText("[" & DateTime.Now & "] No eligible item available for " & examineeNum & "th examinee at " & ekc & "th item administration. SimulCAT stopped processing.No items available in the content area " & currentContentArea & "." & vbCrLf)
+                                    TextBox100.AppendText("[" & DateTime.Now & "] No eligible item available for " & examineeNum & "th examinee at " & position & "th item administration. SimulCAT stopped processing.No items available in the content area " & currentContentArea & "." & vbCrLf)
                                     FileClose(1)
                                     FileClose(2)
                                     FileClose(100)
@@ -341,7 +341,7 @@ Partial Public Class form1
                                     Exit Sub
                                 End If
 
-                                eetable(pid, itemSeq) = True
+                                itemAdministered(pid, itemSeq) = True
                                 itu(itemSeq) += 1
                                 ' A retireCriterion of 0 turns retirement off. When previous plus
                                 ' current usage reaches the criterion, itr gets the current day;
@@ -350,7 +350,7 @@ Partial Public Class form1
                                     'retire the item
                                     itr(itemSeq) = totalTimeSlots
                                 End If
-                                data(0, pid, ekc) = itemSeq
+                                data(0, pid, position) = itemSeq
 
                                 Dim currentThetaValue As Single
                                 Dim use_particulardifgroup As Boolean
@@ -375,25 +375,25 @@ Partial Public Class form1
                                 End If
 
                                 If RadioButton82.Checked Then
-                                    DetermineItemsForPocket3(data, pocketItems, pid, ekc, currentThetaValue, pocketItemCount)
+                                    DetermineItemsForPocket3(data, pocketItems, pid, position, currentThetaValue, pocketItemCount)
                                 End If
                                 If RadioButton83.Checked Then
-                                    DetermineItemsForPocket_MW(data, pocketItems, pid, ekc, currentThetaValue, pocketItemCount)
+                                    DetermineItemsForPocket_MW(data, pocketItems, pid, position, currentThetaValue, pocketItemCount)
                                 End If
 
                                 ''''SIMULATE RESPONSEDATA
-                                data(1, pid, ekc) = GenResp(itemSeq, currentThetaValue, use_particulardifgroup)
+                                data(1, pid, position) = GenResp(itemSeq, currentThetaValue, use_particulardifgroup)
 
                                 ' data(2) keeps the generated response before the by-chance
                                 ' zeroing below, while data(1) holds the response used for
                                 ' scoring. The score line writes data(2) and the response matrix
                                 ' writes data(1).
-                                data(2, pid, ekc) = data(1, pid, ekc)
+                                data(2, pid, position) = data(1, pid, position)
 
-                                If RadioButton84.Checked And exposebychance(pid, ekc) Then
+                                If RadioButton84.Checked And exposebychance(pid, position) Then
                                     ' In by-chance mode a response at a marked position is scored
                                     ' as 0 whatever was generated.
-                                    data(1, pid, ekc) = 0
+                                    data(1, pid, position) = 0
                                 End If
 
                                 Dim currentThetaEst As Single
@@ -406,26 +406,26 @@ Partial Public Class form1
                                 ' receive pocketItems. Each estimator returns the estimate in (0)
                                 ' and the value stored in nq in (1), and each starts from the
                                 ' initial estimate theta(pid, 0).
-                                If RadioButton81.Checked Or RadioButton84.Checked Or m_adm = ekc Then
+                                If RadioButton81.Checked Or RadioButton84.Checked Or m_adm = position Then
                                     Select Case estimationMethod
                                         Case EST_METHOD.ML
                                             Dim thetaest As Single()
-                                            thetaest = MLE(data, pid, ekc, theta(pid, 0))
+                                            thetaest = MLE(data, pid, position, theta(pid, 0))
                                             currentThetaEst = thetaest(0)
                                             currentNQ = thetaest(1)
                                         Case EST_METHOD.MLF
                                             Dim thetaest As Single()
-                                            thetaest = MLEF(data, pid, ekc, theta(pid, 0))
+                                            thetaest = MLEF(data, pid, position, theta(pid, 0))
                                             currentThetaEst = thetaest(0)
                                             currentNQ = thetaest(1)
                                         Case EST_METHOD.MAP
                                             Dim thetaest As Single()
-                                            thetaest = MAP(data, pid, ekc, theta(pid, 0))
+                                            thetaest = MAP(data, pid, position, theta(pid, 0))
                                             currentThetaEst = thetaest(0)
                                             currentNQ = thetaest(1)
                                         Case EST_METHOD.EAP
                                             Dim thetaest As Single()
-                                            thetaest = EAP(data, pid, ekc, theta(pid, 0))
+                                            thetaest = EAP(data, pid, position, theta(pid, 0))
                                             currentThetaEst = thetaest(0)
                                             currentNQ = thetaest(1)
                                     End Select 'EST_METHOD
@@ -433,22 +433,22 @@ Partial Public Class form1
                                     Select Case estimationMethod
                                         Case EST_METHOD.ML
                                             Dim thetaest As Single()
-                                            thetaest = MLE_IP(data, pocketItems, pid, ekc, theta(pid, 0))
+                                            thetaest = MLE_IP(data, pocketItems, pid, position, theta(pid, 0))
                                             currentThetaEst = thetaest(0)
                                             currentNQ = thetaest(1)
                                         Case EST_METHOD.MLF
                                             Dim thetaest As Single()
-                                            thetaest = MLEF_IP(data, pocketItems, pid, ekc, theta(pid, 0))
+                                            thetaest = MLEF_IP(data, pocketItems, pid, position, theta(pid, 0))
                                             currentThetaEst = thetaest(0)
                                             currentNQ = thetaest(1)
                                         Case EST_METHOD.MAP
                                             Dim thetaest As Single()
-                                            thetaest = MAP_IP(data, pocketItems, pid, ekc, theta(pid, 0))
+                                            thetaest = MAP_IP(data, pocketItems, pid, position, theta(pid, 0))
                                             currentThetaEst = thetaest(0)
                                             currentNQ = thetaest(1)
                                         Case EST_METHOD.EAP
                                             Dim thetaest As Single()
-                                            thetaest = EAP_IP(data, pocketItems, pid, ekc, theta(pid, 0))
+                                            thetaest = EAP_IP(data, pocketItems, pid, position, theta(pid, 0))
                                             currentThetaEst = thetaest(0)
                                             currentNQ = thetaest(1)
                                     End Select
@@ -458,47 +458,47 @@ Partial Public Class form1
                                 ' previous estimate is capped at estimateJump in either direction.
                                 ' Example: previous 0.0, new 1.7, jump 0.5 gives 0.5; new -0.2 is
                                 ' kept as is.
-                                If CheckBox42.Checked And ekc <= estimateJumpEnd Then
-                                    If theta(pid, ekc - 1) - currentThetaEst >= estimateJump Then
-                                        theta(pid, ekc) = theta(pid, ekc - 1) - estimateJump
-                                    ElseIf theta(pid, ekc - 1) - currentThetaEst <= -1 * estimateJump Then
-                                        theta(pid, ekc) = theta(pid, ekc - 1) + estimateJump
+                                If CheckBox42.Checked And position <= estimateJumpEnd Then
+                                    If theta(pid, position - 1) - currentThetaEst >= estimateJump Then
+                                        theta(pid, position) = theta(pid, position - 1) - estimateJump
+                                    ElseIf theta(pid, position - 1) - currentThetaEst <= -1 * estimateJump Then
+                                        theta(pid, position) = theta(pid, position - 1) + estimateJump
                                     Else
-                                        theta(pid, ekc) = currentThetaEst
+                                        theta(pid, position) = currentThetaEst
                                     End If
                                 Else
-                                    theta(pid, ekc) = currentThetaEst
+                                    theta(pid, position) = currentThetaEst
                                 End If
 
-                                nq(pid, ekc) = currentNQ
+                                nq(pid, position) = currentNQ
                                 ' Truncation comes after the jump cap, so the bounds win over it.
                                 If CheckBox41.Checked Then '' truncate the initial and final theta estimate 
-                                    If theta(pid, ekc) > thetaUpperBound Then
-                                        theta(pid, ekc) = thetaUpperBound
+                                    If theta(pid, position) > thetaUpperBound Then
+                                        theta(pid, position) = thetaUpperBound
                                     End If
 
-                                    If theta(pid, ekc) < thetaLowerBound Then
-                                        theta(pid, ekc) = thetaLowerBound
+                                    If theta(pid, position) < thetaLowerBound Then
+                                        theta(pid, position) = thetaLowerBound
                                     End If
                                 End If
 
                                 'compute obs TIF and SEE
                                 Dim tif_see() As Single
-                                tif_see = ComputeTIF_SEE(data, pid, ekc, theta(pid, ekc))
-                                tif(pid, ekc) = tif_see(0)
+                                tif_see = ComputeTIF_SEE(data, pid, position, theta(pid, position))
+                                tif(pid, position) = tif_see(0)
                                 ' Here an SEE above 10 is stored as 9.999, the same value used as
                                 ' the starting SE. The final re-estimations below store the SEE as
                                 ' returned.
                                 If tif_see(1) > 10 Then
-                                    se(pid, ekc) = 9.999
+                                    se(pid, position) = 9.999
                                 Else
-                                    se(pid, ekc) = tif_see(1)
+                                    se(pid, position) = tif_see(1)
                                 End If
 
                                 ''updated stopping rules: the stopping rules may have multiple levels and is computed based on the examinee's responses
 
-                                If (RadioButton51.Checked And ekc = fixedLength) Or ekc = m Then
-                                    terminate(pid) = ekc
+                                If (RadioButton51.Checked And position = fixedLength) Or position = m Then
+                                    terminate(pid) = position
                                 End If
 
                                 ' Variable length: count the enabled rules that are met. The test
@@ -507,25 +507,25 @@ Partial Public Class form1
                                 If RadioButton52.Checked Then ''If terminating rules are associated with minimum length, maximum length, maximum SEE, and numLastItems, or maximum length
                                     Dim allTermRules As Integer
                                     allTermRules = 0
-                                    If CheckBox51.Checked And ekc >= minLength Then
+                                    If CheckBox51.Checked And position >= minLength Then
                                         allTermRules += 1
                                     End If
-                                    If CheckBox52.Checked And ekc <= maxLength Then
+                                    If CheckBox52.Checked And position <= maxLength Then
                                         allTermRules += 1
                                     End If
-                                    If CheckBox53.Checked And se(pid, ekc) <= maxSEE Then
+                                    If CheckBox53.Checked And se(pid, position) <= maxSEE Then
                                         allTermRules += 1
                                     End If
                                     ' Needs at least numLastItems estimates. Example: numLastItems
-                                    ' = 3 at ekc = 5 compares theta 5 with thetas 4 and 3. The ekc
+                                    ' = 3 at position = 5 compares theta 5 with thetas 4 and 3. The position
                                     ' >= numLastItems guard keeps the initial estimate, index 0,
                                     ' out of the comparison.
-                                    If CheckBox54.Checked And ekc >= numLastItems Then
+                                    If CheckBox54.Checked And position >= numLastItems Then
                                         Dim i_th As Integer
                                         Dim withinCI As Boolean
                                         withinCI = True
                                         For i_th = 2 To numLastItems
-                                            If Math.Abs(theta(pid, ekc) - theta(pid, ekc - i_th + 1)) > limitForThetaChange Then
+                                            If Math.Abs(theta(pid, position) - theta(pid, position - i_th + 1)) > limitForThetaChange Then
                                                 withinCI = False
                                             End If
                                         Next
@@ -534,8 +534,8 @@ Partial Public Class form1
                                         End If
                                     End If
 
-                                    If allTermRules = numTerminationRules Or ekc = maxLength Or ekc = m Then
-                                        terminate(pid) = ekc
+                                    If allTermRules = numTerminationRules Or position = maxLength Or position = m Then
+                                        terminate(pid) = position
                                     End If
 
                                 End If
@@ -544,97 +544,97 @@ Partial Public Class form1
                                 ' final estimate with MLE whatever the chosen method, then
                                 ' truncates and recomputes TIF and SEE. nq keeps the value from
                                 ' the regular estimate.
-                                If terminate(pid) = ekc And CheckBox43.Checked Then
+                                If terminate(pid) = position And CheckBox43.Checked Then
                                     Dim finalEst As Single()
-                                    finalEst = MLE(data, pid, ekc, theta(pid, 0))
+                                    finalEst = MLE(data, pid, position, theta(pid, 0))
                                     currentThetaEst = finalEst(0)
 
-                                    theta(pid, ekc) = currentThetaEst
+                                    theta(pid, position) = currentThetaEst
 
                                     If CheckBox41.Checked Then '' truncate the initial and final theta estimate 
-                                        If theta(pid, ekc) > thetaUpperBound Then
-                                            theta(pid, ekc) = thetaUpperBound
+                                        If theta(pid, position) > thetaUpperBound Then
+                                            theta(pid, position) = thetaUpperBound
                                         End If
 
-                                        If theta(pid, ekc) < thetaLowerBound Then
-                                            theta(pid, ekc) = thetaLowerBound
+                                        If theta(pid, position) < thetaLowerBound Then
+                                            theta(pid, position) = thetaLowerBound
                                         End If
                                     End If
 
                                     'compute obs TIF and SEE
-                                    tif_see = ComputeTIF_SEE(data, pid, ekc, theta(pid, ekc))
-                                    tif(pid, ekc) = tif_see(0)
-                                    se(pid, ekc) = tif_see(1)
+                                    tif_see = ComputeTIF_SEE(data, pid, position, theta(pid, position))
+                                    tif(pid, position) = tif_see(0)
+                                    se(pid, position) = tif_see(1)
                                 End If
 
                                 ' By-chance mode re-estimates at the end with the _EoT variants.
                                 ' This runs after the block above, so with CheckBox43 also set the
                                 ' MLE_EoT result is the one kept.
-                                If terminate(pid) = ekc And RadioButton84.Checked Then
+                                If terminate(pid) = position And RadioButton84.Checked Then
                                     Select Case estimationMethod
                                         Case EST_METHOD.ML
                                             Dim thetaest As Single()
-                                            thetaest = MLE_EoT(data, pid, ekc, theta(pid, 0))
+                                            thetaest = MLE_EoT(data, pid, position, theta(pid, 0))
                                             currentThetaEst = thetaest(0)
                                             currentNQ = thetaest(1)
                                         Case EST_METHOD.MLF
                                             Dim thetaest As Single()
-                                            thetaest = MLEF_EoT(data, pid, ekc, theta(pid, 0))
+                                            thetaest = MLEF_EoT(data, pid, position, theta(pid, 0))
                                             currentThetaEst = thetaest(0)
                                             currentNQ = thetaest(1)
                                         Case EST_METHOD.MAP
                                             Dim thetaest As Single()
-                                            thetaest = MAP_EoT(data, pid, ekc, theta(pid, 0))
+                                            thetaest = MAP_EoT(data, pid, position, theta(pid, 0))
                                             currentThetaEst = thetaest(0)
                                             currentNQ = thetaest(1)
                                         Case EST_METHOD.EAP
                                             Dim thetaest As Single()
-                                            thetaest = EAP_EoT(data, pid, ekc, theta(pid, 0))
+                                            thetaest = EAP_EoT(data, pid, position, theta(pid, 0))
                                             currentThetaEst = thetaest(0)
                                             currentNQ = thetaest(1)
                                     End Select
 
                                     If CheckBox43.Checked Then
                                         Dim thetaest As Single()
-                                        thetaest = MLE_EoT(data, pid, ekc, theta(pid, 0))
+                                        thetaest = MLE_EoT(data, pid, position, theta(pid, 0))
                                         currentThetaEst = thetaest(0)
                                         currentNQ = thetaest(1)
                                     End If
 
-                                    theta(pid, ekc) = currentThetaEst
+                                    theta(pid, position) = currentThetaEst
 
                                     If CheckBox41.Checked Then '' truncate the initial and final theta estimate 
-                                        If theta(pid, ekc) > thetaUpperBound Then
-                                            theta(pid, ekc) = thetaUpperBound
+                                        If theta(pid, position) > thetaUpperBound Then
+                                            theta(pid, position) = thetaUpperBound
                                         End If
 
-                                        If theta(pid, ekc) < thetaLowerBound Then
-                                            theta(pid, ekc) = thetaLowerBound
+                                        If theta(pid, position) < thetaLowerBound Then
+                                            theta(pid, position) = thetaLowerBound
                                         End If
                                     End If
 
                                     'compute obs TIF and SEE
-                                    tif_see = ComputeTIF_SEE(data, pid, ekc, theta(pid, ekc))
-                                    tif(pid, ekc) = tif_see(0)
-                                    se(pid, ekc) = tif_see(1)
+                                    tif_see = ComputeTIF_SEE(data, pid, position, theta(pid, position))
+                                    tif(pid, position) = tif_see(0)
+                                    se(pid, position) = tif_see(1)
                                 End If
 
                                 ''true TIF, SEE
                                 Dim true_tif_see() As Single
                                 ' Same administered items, evaluated at the true theta instead of
                                 ' the estimate.
-                                true_tif_see = ComputeTIF_SEE(data, pid, ekc, currentThetaValue)
-                                trueTif_y(pid, ekc) = true_tif_see(0)
-                                trueThetaSEE(pid, ekc) = true_tif_see(1)
+                                true_tif_see = ComputeTIF_SEE(data, pid, position, currentThetaValue)
+                                trueTif_y(pid, position) = true_tif_see(0)
+                                trueThetaSEE(pid, position) = true_tif_see(1)
 
                             End If
 
                         Next
 
-                        timing(ekc, n)
+                        timing(position, n)
 
                         ToolStripProgressBar3.Maximum = m_adm
-                        ToolStripProgressBar3.Value = ekc
+                        ToolStripProgressBar3.Value = position
                         Application.DoEvents()
 
                     Next
@@ -654,17 +654,17 @@ Partial Public Class form1
                         s = s & CStr(slotTime) & Chr(9)
                         s = s & CStr(n_exam - itemAdm + k_th) & Chr(9)
 
-                        ieKLG.Add(New Person(CStr(n_exam - itemAdm + k_th), ""))
-                        With ieKLG(ieKLG.Count - 1)
+                        persons.Add(New Person(CStr(n_exam - itemAdm + k_th), ""))
+                        With persons(persons.Count - 1)
                             .theta.Add(CDbl(ThetaGrid.Rows(n_exam - itemAdm + k_th - 1).Cells(1).Value))
                         End With
 
                         ' terminate(k_th) is the final test length and indexes the final estimate,
                         ' SE and true SEE.
-                        ieKLG(ieKLG.Count - 1).NOfAdministeredItems = terminate(k_th)
-                        ieKLG(ieKLG.Count - 1).thetaEst.Add(theta(k_th, terminate(k_th)))
-                        ieKLG(ieKLG.Count - 1).thetaEstSEE.Add(se(k_th, terminate(k_th)))
-                        ieKLG(ieKLG.Count - 1).trueThetaSEE.Add(trueThetaSEE(k_th, terminate(k_th)))
+                        persons(persons.Count - 1).NOfAdministeredItems = terminate(k_th)
+                        persons(persons.Count - 1).thetaEst.Add(theta(k_th, terminate(k_th)))
+                        persons(persons.Count - 1).thetaEstSEE.Add(se(k_th, terminate(k_th)))
+                        persons(persons.Count - 1).trueThetaSEE.Add(trueThetaSEE(k_th, terminate(k_th)))
 
                         s = s & String.Format("{0,6}", Format(CDbl(ThetaGrid.Rows(n_exam - itemAdm + k_th - 1).Cells(1).Value), "0.000")) & Chr(9)
                         s = s & CStr(terminate(k_th)) & Chr(9)
@@ -708,7 +708,7 @@ Partial Public Class form1
 
                             Dim i_item, j_resp As Integer
                             For i_item = 1 To m
-                                If eetable(k_th, i_item) Then
+                                If itemAdministered(k_th, i_item) Then
                                     For j_resp = 1 To terminate(k_th)
                                         If data(0, k_th, j_resp) = i_item Then
                                             responseLine = responseLine + CStr(data(1, k_th, j_resp))
@@ -848,19 +848,19 @@ Partial Public Class form1
                 Next
             End If
 
-            ' The file name has no replication suffix, so each replication overwrites it. ieKLG is
+            ' The file name has no replication suffix, so each replication overwrites it. persons is
             ' rebuilt per replication, so the file holds the last replication's statistics.
             If CheckBox99.Checked Then 'summarize error stats
                 fname = Path.GetDirectoryName(TextBox4.Text) & "\" & Path.GetFileNameWithoutExtension(TextBox4.Text) & "_ErrStats.txt"
                 FileOpen(3, fname, OpenMode.Output)
                 Dim minTheta, maxTheta As Object
-                minTheta = (From p In ieKLG Select (p.theta.Item(0))).Min
-                maxTheta = (From p In ieKLG Select (p.theta.Item(0))).Max
-                Dim cbias_ As Double = DorreNia.CBIAS(ieKLG, 0, minTheta, Double.PositiveInfinity)
-                Dim crmse_ As Double = DorreNia.CRMSE(ieKLG, 0, minTheta, Double.PositiveInfinity)
-                Dim cmae_ As Double = DorreNia.CMAE(ieKLG, 0, minTheta, Double.PositiveInfinity)
-                Dim cSEET_ As Double = DorreNia.CSEET(ieKLG, 0, minTheta, Double.PositiveInfinity)
-                PrintLine(3, "N         = " & ieKLG.Count)
+                minTheta = (From p In persons Select (p.theta.Item(0))).Min
+                maxTheta = (From p In persons Select (p.theta.Item(0))).Max
+                Dim cbias_ As Double = DorreNia.CBIAS(persons, 0, minTheta, Double.PositiveInfinity)
+                Dim crmse_ As Double = DorreNia.CRMSE(persons, 0, minTheta, Double.PositiveInfinity)
+                Dim cmae_ As Double = DorreNia.CMAE(persons, 0, minTheta, Double.PositiveInfinity)
+                Dim cSEET_ As Double = DorreNia.CSEET(persons, 0, minTheta, Double.PositiveInfinity)
+                PrintLine(3, "N         = " & persons.Count)
                 PrintLine(3, "BIAS      = " & Format(cbias_, "0.00000"))
                 PrintLine(3, "RMSE      = " & Format(crmse_, "0.00000"))
                 PrintLine(3, "MAE       = " & Format(cmae_, "0.00000"))
@@ -889,12 +889,12 @@ Partial Public Class form1
                     End If
                     ' Bins are half-open [min, max), so a true theta at or above 9.25 falls in no
                     ' bin.
-                    Dim numCases As Integer = (From p In ieKLG Where p.theta(0) >= specMinTheta AndAlso p.theta(0) < specMaxTheta).Count
-                    Dim cbias As Double = DorreNia.CBIAS(ieKLG, 0, specMinTheta, specMaxTheta)
-                    Dim crmse As Double = DorreNia.CRMSE(ieKLG, 0, specMinTheta, specMaxTheta)
-                    Dim cmae As Double = DorreNia.CMAE(ieKLG, 0, specMinTheta, specMaxTheta)
-                    Dim cSEET As Double = DorreNia.CSEET(ieKLG, 0, specMinTheta, specMaxTheta)
-                    Dim cTL As Double = DorreNia.CTestLength(ieKLG, 0, specMinTheta, specMaxTheta)
+                    Dim numCases As Integer = (From p In persons Where p.theta(0) >= specMinTheta AndAlso p.theta(0) < specMaxTheta).Count
+                    Dim cbias As Double = DorreNia.CBIAS(persons, 0, specMinTheta, specMaxTheta)
+                    Dim crmse As Double = DorreNia.CRMSE(persons, 0, specMinTheta, specMaxTheta)
+                    Dim cmae As Double = DorreNia.CMAE(persons, 0, specMinTheta, specMaxTheta)
+                    Dim cSEET As Double = DorreNia.CSEET(persons, 0, specMinTheta, specMaxTheta)
+                    Dim cTL As Double = DorreNia.CTestLength(persons, 0, specMinTheta, specMaxTheta)
                     Theta_temp = Theta_temp & Format((cm + 0.25), "0.0") & Chr(9)
                     Total_temp = Total_temp & CStr(numCases) & Chr(9)
                     CBIAS_temp = CBIAS_temp & Format(cbias, "0.000") & Chr(9)

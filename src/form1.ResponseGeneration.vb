@@ -29,17 +29,14 @@ Partial Public Class form1
 
     ''' <summary>
     ''' Draws one response per person and item, writes one line per person to file 33, and fills x,
-    ''' meanX, numberCorrectItem and pValue. Person September is ThetaGrid row September - 1:
+    ''' meanX, numberCorrectItem and pValue. A person is ThetaGrid row person - 1:
     ''' Cells(0) is the label and Cells(1) to Cells(nDim) are the abilities. Items and persons are
     ''' 1-based. PTM has 10 slots, so polytomous items need cate(k) of at most 10.
     ''' </summary>
     Private Sub genres()
         Dim PTM(9) As Single
-        Dim TK(9) As Single
-        Dim Rnd1, FF6 As Single
-        Dim sumtmp As Integer
-        Dim FF5 As Double
-        Dim FF(9) As Double
+        Dim Rnd1, cumulative As Single
+        Dim weightSum As Double
 
         ReDim resp(m), pValue(m), ptbs(m)
         ReDim x(n), numberCorrectItem(m)
@@ -64,7 +61,7 @@ Partial Public Class form1
 
         ToolStripProgressBar3.Minimum = 0
         ToolStripProgressBar3.Maximum = n
-        For September = 1 To n
+        For person = 1 To n
             resline = ""
             For k = 1 To m
 
@@ -80,7 +77,7 @@ Partial Public Class form1
                     'for those with low abilities to rise with some probability.
 
                     'Calculate the response to each item from the formulas
-                    PTM(1) = c(k, 1) + (1 - c(k, 1)) * (Math.Exp(D * a(k, 1) * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, 1))) / (1 + Math.Exp(D * a(k, 1) * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, 1)))))
+                    PTM(1) = c(k, 1) + (1 - c(k, 1)) * (Math.Exp(D * a(k, 1) * (ThetaGrid.Rows(person - 1).Cells(1).Value - b(k, 1))) / (1 + Math.Exp(D * a(k, 1) * (ThetaGrid.Rows(person - 1).Cells(1).Value - b(k, 1)))))
                     Rnd1 = VB.Rnd()
                     ' Rnd is in [0, 1), so a 1 comes with probability PTM(1); with P = 0.7 about
                     ' 70% of draws score 1.
@@ -97,7 +94,7 @@ Partial Public Class form1
                     c(k, 1) = 0         'Designate c(k;1) as 0.0, and make no allowances for the response probability
                     'for those with low abilities to rise with some probability.
                     'Calculate the response to each item from the formulas
-                    PTM(1) = c(k, 1) + (1 - c(k, 1)) * (Math.Exp(D * a(k, 1) * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, 1))) / (1 + Math.Exp(D * a(k, 1) * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, 1)))))
+                    PTM(1) = c(k, 1) + (1 - c(k, 1)) * (Math.Exp(D * a(k, 1) * (ThetaGrid.Rows(person - 1).Cells(1).Value - b(k, 1))) / (1 + Math.Exp(D * a(k, 1) * (ThetaGrid.Rows(person - 1).Cells(1).Value - b(k, 1)))))
                     Rnd1 = VB.Rnd()
                     If Rnd1 < PTM(1) Then
                         resp(k) = 1
@@ -110,7 +107,7 @@ Partial Public Class form1
                 If model(k) = "3PLM" Then
                     ' For the model of Dichotomous item response theory
                     'Calculate the response to each item from the formulas
-                    PTM(1) = c(k, 1) + (1 - c(k, 1)) * (Math.Exp(D * a(k, 1) * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, 1))) / (1 + Math.Exp(D * a(k, 1) * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, 1)))))
+                    PTM(1) = c(k, 1) + (1 - c(k, 1)) * (Math.Exp(D * a(k, 1) * (ThetaGrid.Rows(person - 1).Cells(1).Value - b(k, 1))) / (1 + Math.Exp(D * a(k, 1) * (ThetaGrid.Rows(person - 1).Cells(1).Value - b(k, 1)))))
 
                     Rnd1 = VB.Rnd()
                     If Rnd1 < PTM(1) Then
@@ -124,19 +121,19 @@ Partial Public Class form1
                     Dim z As Single
                     Select Case nDim
                         Case 2
-                            z = a(k, 1) * ThetaGrid.Rows(September - 1).Cells(1).Value + a(k, 2) * ThetaGrid.Rows(September - 1).Cells(2).Value
+                            z = a(k, 1) * ThetaGrid.Rows(person - 1).Cells(1).Value + a(k, 2) * ThetaGrid.Rows(person - 1).Cells(2).Value
                             PTM(1) = c(k, 1) + (1 - c(k, 1)) * (Math.Exp(D * (z - b(k, 1))) / (1 + Math.Exp(D * (z - b(k, 1)))))
                         Case 3
                             Dim z1 As Single
-                            z1 = a(k, 1) * ThetaGrid.Rows(September - 1).Cells(1).Value + a(k, 2) * ThetaGrid.Rows(September - 1).Cells(2).Value + a(k, 3) * ThetaGrid.Rows(September - 1).Cells(3).Value
+                            z1 = a(k, 1) * ThetaGrid.Rows(person - 1).Cells(1).Value + a(k, 2) * ThetaGrid.Rows(person - 1).Cells(2).Value + a(k, 3) * ThetaGrid.Rows(person - 1).Cells(3).Value
                             PTM(1) = c(k, 1) + (1 - c(k, 1)) * (Math.Exp(D * (z1 - b(k, 1))) / (1 + Math.Exp(D * (z1 - b(k, 1)))))
                         Case 4
                             Dim z2 As Single
-                            z2 = a(k, 1) * ThetaGrid.Rows(September - 1).Cells(1).Value + a(k, 2) * ThetaGrid.Rows(September - 1).Cells(2).Value + a(k, 3) * ThetaGrid.Rows(September - 1).Cells(3).Value + a(k, 4) * ThetaGrid.Rows(September - 1).Cells(4).Value
+                            z2 = a(k, 1) * ThetaGrid.Rows(person - 1).Cells(1).Value + a(k, 2) * ThetaGrid.Rows(person - 1).Cells(2).Value + a(k, 3) * ThetaGrid.Rows(person - 1).Cells(3).Value + a(k, 4) * ThetaGrid.Rows(person - 1).Cells(4).Value
                             PTM(1) = c(k, 1) + (1 - c(k, 1)) * (Math.Exp(D * (z2 - b(k, 1))) / (1 + Math.Exp(D * (z2 - b(k, 1)))))
                         Case 5
                             Dim z3 As Single
-                            z3 = a(k, 1) * ThetaGrid.Rows(September - 1).Cells(1).Value + a(k, 2) * ThetaGrid.Rows(September - 1).Cells(2).Value + a(k, 3) * ThetaGrid.Rows(September - 1).Cells(3).Value + a(k, 4) * ThetaGrid.Rows(September - 1).Cells(4).Value + a(k, 5) * ThetaGrid.Rows(September - 1).Cells(5).Value
+                            z3 = a(k, 1) * ThetaGrid.Rows(person - 1).Cells(1).Value + a(k, 2) * ThetaGrid.Rows(person - 1).Cells(2).Value + a(k, 3) * ThetaGrid.Rows(person - 1).Cells(3).Value + a(k, 4) * ThetaGrid.Rows(person - 1).Cells(4).Value + a(k, 5) * ThetaGrid.Rows(person - 1).Cells(5).Value
                             PTM(1) = c(k, 1) + (1 - c(k, 1)) * (Math.Exp(D * (z3 - b(k, 1))) / (1 + Math.Exp(D * (z3 - b(k, 1)))))
                         ' Only nDim 2 to 5 are handled. Any other value leaves mid-run: lines
                         ' already printed stay in file 33, the current person's line is lost, and
@@ -158,11 +155,11 @@ Partial Public Class form1
                     'Categorical variables cate(k) specified, where the cate(k) > 2
 
                     'Calculate the response to each item from the formulas
-                    For GRM = 1 To CInt(cate(k)) - 1
-                        ' PTM(GRM) is the chance of scoring GRM or higher; Math.Exp(1.0) ^ x
+                    For j = 1 To CInt(cate(k)) - 1
+                        ' PTM(j) is the chance of scoring j or higher; Math.Exp(1.0) ^ x
                         ' equals e^x.
-                        PTM(GRM) = Math.Exp(1.0) ^ (D * a(k, 1) * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, GRM))) / (1 + Math.Exp(1.0) ^ (D * a(k, 1) * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, GRM))))
-                    Next GRM
+                        PTM(j) = Math.Exp(1.0) ^ (D * a(k, 1) * (ThetaGrid.Rows(person - 1).Cells(1).Value - b(k, j))) / (1 + Math.Exp(1.0) ^ (D * a(k, 1) * (ThetaGrid.Rows(person - 1).Cells(1).Value - b(k, j))))
+                    Next j
 
                     Rnd1 = VB.Rnd()
                     resp(k) = 0
@@ -170,9 +167,9 @@ Partial Public Class form1
                     ' This picks the right category only while b(k, 1..) rises, so that PTM falls.
                     ' With PTM = 0.9, 0.6, 0.2 and Rnd1 = 0.5 the response is 2. Categories run 0
                     ' to cate(k) - 1.
-                    For GRM = 1 To CInt(cate(k)) - 1
-                        If Rnd1 < PTM(GRM) Then resp(k) = GRM
-                    Next GRM
+                    For j = 1 To CInt(cate(k)) - 1
+                        If Rnd1 < PTM(j) Then resp(k) = j
+                    Next j
                 End If
 
 
@@ -184,7 +181,7 @@ Partial Public Class form1
                     Dim PP2(10) As Single
                     Dim PP3(10) As Single
                     'prepare cumulative probability and loop variables
-                    FF5 = 0
+                    weightSum = 0
                     b(k, 0) = 0
                     ' Category 0 has logit 0, so its weight is e^0 = 1. Each other category adds
                     ' its step D * (theta - b - c) to the running sum, as in PCM and GPCM, with
@@ -194,27 +191,27 @@ Partial Public Class form1
                             PP1(I) = 1
                             PP2(I) = 0
                         Else
-                            PP1(I) = 1.0 / (1.0 + Math.Exp(-D * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, I) - c(k, I))))
-                            PP2(I) = D * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, 1) - c(k, I)) + PP2(I - 1)
+                            PP1(I) = 1.0 / (1.0 + Math.Exp(-D * (ThetaGrid.Rows(person - 1).Cells(1).Value - b(k, I) - c(k, I))))
+                            PP2(I) = D * (ThetaGrid.Rows(person - 1).Cells(1).Value - b(k, 1) - c(k, I)) + PP2(I - 1)
                         End If
                         PP3(I) = Math.Exp(PP2(I))
-                        FF5 = FF5 + PP3(I)
+                        weightSum = weightSum + PP3(I)
                     Next I
 
                     'Calculate each probability by category
                     For I As Integer = 0 To CDbl(cate(k)) - 1
-                        PTM(I) = PP3(I) / FF5
+                        PTM(I) = PP3(I) / weightSum
                     Next I
 
                     'Evaluate with uniform random numbers using the calculated probabilities
                     Rnd1 = VB.Rnd()
                     resp(k) = 0
 
-                    FF6 = 0
+                    cumulative = 0
 
                     For I As Integer = 0 To CInt(cate(k)) - 1
-                        FF6 = FF6 + PTM(I)
-                        If ((FF6 - PTM(I) <= Rnd1) And (Rnd1 < FF6)) Then resp(k) = I
+                        cumulative = cumulative + PTM(I)
+                        If ((cumulative - PTM(I) <= Rnd1) And (Rnd1 < cumulative)) Then resp(k) = I
                     Next I
 
                 End If
@@ -227,7 +224,7 @@ Partial Public Class form1
                     Dim PP2(10) As Single
                     Dim PP3(10) As Single
                     'prepare cumulative probability and loop variables
-                    FF5 = 0
+                    weightSum = 0
 
                     b(k, 0) = 0
                     ' PP2 is a running sum of D * (theta - b). With D = 1, theta = 0, b1 = -1, b2
@@ -237,26 +234,26 @@ Partial Public Class form1
                             PP1(I) = 1
                             PP2(I) = 0
                         Else
-                            PP1(I) = 1.0 / (1.0 + Math.Exp(-D * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, I))))
-                            PP2(I) = D * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, I)) + PP2(I - 1)
+                            PP1(I) = 1.0 / (1.0 + Math.Exp(-D * (ThetaGrid.Rows(person - 1).Cells(1).Value - b(k, I))))
+                            PP2(I) = D * (ThetaGrid.Rows(person - 1).Cells(1).Value - b(k, I)) + PP2(I - 1)
                         End If
                         PP3(I) = Math.Exp(PP2(I))
-                        FF5 = FF5 + PP3(I)
+                        weightSum = weightSum + PP3(I)
                     Next I
 
                     'Calculate each probability by category
                     For I As Integer = 0 To cate(k) - 1
-                        PTM(I) = PP3(I) / FF5
+                        PTM(I) = PP3(I) / weightSum
                     Next I
 
                     'Evaluate with uniform random numbers using the calculated probabilities
                     Rnd1 = VB.Rnd()
                     resp(k) = 0
-                    FF6 = 0
+                    cumulative = 0
 
                     For I As Integer = 0 To CInt(cate(k)) - 1
-                        FF6 = FF6 + PTM(I)
-                        If ((FF6 - PTM(I) <= Rnd1) And (Rnd1 < FF6)) Then resp(k) = I
+                        cumulative = cumulative + PTM(I)
+                        If ((cumulative - PTM(I) <= Rnd1) And (Rnd1 < cumulative)) Then resp(k) = I
                     Next I
 
                 End If
@@ -269,7 +266,7 @@ Partial Public Class form1
                     Dim PP2(10) As Single
                     Dim PP3(10) As Single
                     'prepare cumulative probability and loop variables
-                    FF5 = 0
+                    weightSum = 0
                     b(k, 0) = 0
                     ' Same as PCM, with each step scaled by a(k, 1).
                     For I As Integer = 0 To cate(k) - 1
@@ -277,26 +274,26 @@ Partial Public Class form1
                             PP1(I) = 1
                             PP2(I) = 0
                         Else
-                            PP1(I) = 1.0 / (1.0 + Math.Exp(-D * a(k, 1) * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, I))))
-                            PP2(I) = D * a(k, 1) * (ThetaGrid.Rows(September - 1).Cells(1).Value - b(k, I)) + PP2(I - 1)
+                            PP1(I) = 1.0 / (1.0 + Math.Exp(-D * a(k, 1) * (ThetaGrid.Rows(person - 1).Cells(1).Value - b(k, I))))
+                            PP2(I) = D * a(k, 1) * (ThetaGrid.Rows(person - 1).Cells(1).Value - b(k, I)) + PP2(I - 1)
                         End If
                         PP3(I) = Math.Exp(PP2(I))
-                        FF5 = FF5 + PP3(I)
+                        weightSum = weightSum + PP3(I)
                     Next I
 
                     'Calculate each probability by category
                     For I As Integer = 0 To cate(k) - 1
-                        PTM(I) = PP3(I) / FF5
+                        PTM(I) = PP3(I) / weightSum
                     Next I
 
                     'Evaluate with uniform random numbers using the calculated probabilities
                     Rnd1 = VB.Rnd()
                     resp(k) = 0
-                    FF6 = 0
+                    cumulative = 0
 
                     For I As Integer = 0 To CInt(cate(k)) - 1
-                        FF6 = FF6 + PTM(I)
-                        If ((FF6 - PTM(I) <= Rnd1) And (Rnd1 < FF6)) Then resp(k) = I
+                        cumulative = cumulative + PTM(I)
+                        If ((cumulative - PTM(I) <= Rnd1) And (Rnd1 < cumulative)) Then resp(k) = I
                     Next I
 
                 End If
@@ -306,7 +303,6 @@ Partial Public Class form1
                 ' cate(k) and expb(0) is unused.
                 If model(k).ToString.ToUpper = "NRM" Then
                     'Nominal response model
-                    Dim NRMfff As Integer = -1
                     Dim expb(CInt(cate(k))) As Single
                     Dim expSum As Single
 
@@ -316,7 +312,7 @@ Partial Public Class form1
                     ' Each weight exp(b + a * theta) divided by the total weight gives that
                     ' category's probability.
                     For z = 1 To CInt(cate(k))
-                        expb(z) = Math.Exp(b(k, z) + a(k, z) * ThetaGrid.Rows(September - 1).Cells(1).Value)
+                        expb(z) = Math.Exp(b(k, z) + a(k, z) * ThetaGrid.Rows(person - 1).Cells(1).Value)
                         expSum += expb(z)
                     Next z
                     For z = 1 To CInt(cate(k))
@@ -355,25 +351,25 @@ Partial Public Class form1
                         ' The grid has cate(k) + 1 points, so the cap makes the last point reuse
                         ' index cate(k).
                         If (args >= cate(k)) Then args = cate(k)
-                        If (ThetaGrid.Rows(September - 1).Cells(1).Value = NONtheta) Then
+                        If (ThetaGrid.Rows(person - 1).Cells(1).Value = NONtheta) Then
                             PTM(1) = non(k, args)
                         End If
 
-                        If (((ThetaGrid.Rows(September - 1).Cells(1).Value > NONtheta)) And (ThetaGrid.Rows(September - 1).Cells(1).Value < (NONtheta + NONval))) Then
-                            NONerror = ThetaGrid.Rows(September - 1).Cells(1).Value - NONtheta
+                        If (((ThetaGrid.Rows(person - 1).Cells(1).Value > NONtheta)) And (ThetaGrid.Rows(person - 1).Cells(1).Value < (NONtheta + NONval))) Then
+                            NONerror = ThetaGrid.Rows(person - 1).Cells(1).Value - NONtheta
                             ' Dividing by NONval / NONerror multiplies by the fraction of the step
                             ' covered.
                             PTM(1) = non(k, args) + (non(k, args + 1) - non(k, args)) / (NONval / NONerror)
                         End If
 
                         ' Below -3 the first grid value is used.
-                        If ThetaGrid.Rows(September - 1).Cells(1).Value < -3 Then
+                        If ThetaGrid.Rows(person - 1).Cells(1).Value < -3 Then
                             PTM(1) = non(k, 1)
                         End If
 
                         ' This runs on every pass, so for theta above 3 - NONval the last pass
                         ' wins and its value replaces any interpolation in the top step.
-                        If ((ThetaGrid.Rows(September - 1).Cells(1).Value >= 3) Or ((ThetaGrid.Rows(September - 1).Cells(1).Value + NONval) > 3)) Then
+                        If ((ThetaGrid.Rows(person - 1).Cells(1).Value >= 3) Or ((ThetaGrid.Rows(person - 1).Cells(1).Value + NONval) > 3)) Then
                             PTM(1) = non(k, args)
                         End If
                     Next NONtheta
@@ -387,18 +383,18 @@ Partial Public Class form1
 
                 ' resline gives one digit per item only while every response is below 10.
                 resline = resline & CInt(resp(k))
-                x(September) += resp(k)
+                x(person) += resp(k)
                 numberCorrectItem(k) += resp(k)
             Next k
             Dim TH As String
             ' Labels of 8 or more characters are cut to 8 and followed by two spaces. Shorter
             ' labels get 9 - length spaces from the loop plus one more. Either way the responses
             ' start at column 11.
-            If CStr(ThetaGrid.Rows(September - 1).Cells(0).Value).Length >= 8 Then
-                TH = CStr(ThetaGrid.Rows(September - 1).Cells(0).Value).Substring(0, 8) + "  " & resline
+            If CStr(ThetaGrid.Rows(person - 1).Cells(0).Value).Length >= 8 Then
+                TH = CStr(ThetaGrid.Rows(person - 1).Cells(0).Value).Substring(0, 8) + "  " & resline
             Else
-                TH = CStr(ThetaGrid.Rows(September - 1).Cells(0).Value)
-                For i = CStr(ThetaGrid.Rows(September - 1).Cells(0).Value).Length To 8
+                TH = CStr(ThetaGrid.Rows(person - 1).Cells(0).Value)
+                For i = CStr(ThetaGrid.Rows(person - 1).Cells(0).Value).Length To 8
                     TH = TH + " "
                 Next
                 TH += " " & resline
@@ -406,24 +402,24 @@ Partial Public Class form1
             ' File number 33 must already be open for output when genres runs.
             PrintLine(33, TH)
 
-            ToolStripProgressBar3.Value = September
+            ToolStripProgressBar3.Value = person
             Application.DoEvents()
-            If rep = 1 Then timing(September, n)
+            If rep = 1 Then timing(person, n)
             Application.DoEvents()
 
 
             ' meanX is the mean raw score; with n = 0 it becomes NaN because 0 / 0 on Single does
             ' not throw.
-            meanX += x(September)
-        Next September
+            meanX += x(person)
+        Next person
         meanX /= n
 
-        For September = 1 To m
+        For k = 1 To m
             ' Proportion of the maximum score cate - 1: n = 100, cate "3" and a total of 120 give
             ' 0.6. Dichotomous items need cate "2"; cate "1" divides by zero and gives NaN or
             ' Infinity rather than an error.
-            pValue(September) = numberCorrectItem(September) / (n * (CInt(cate(September)) - 1))
-        Next September
+            pValue(k) = numberCorrectItem(k) / (n * (CInt(cate(k)) - 1))
+        Next k
 
     End Sub
 
