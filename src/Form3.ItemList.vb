@@ -3,8 +3,6 @@ Imports System.Math
 Imports System.Timers
 Imports System.Drawing.Text
 Imports System.Drawing.Drawing2D
-Imports System.Windows.Forms.DataVisualization
-Imports System.Windows.Forms.DataVisualization.Charting
 Imports VB = Microsoft.VisualBasic
 Partial Public Class Form3
     Inherits System.Windows.Forms.Form

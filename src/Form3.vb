@@ -52,7 +52,6 @@ Partial Public Class Form3
             'Cummulative Probability (Boundary Curve)
             Dim oU, oL As Single
             Dim Pcat(numCate - 1) As Single
-            Dim pCateSet() As Single, TotalPset() As Single
             oU = 0
             form1.b(itemIndex, 0) = 0
             For cate As Integer = 0 To form1.cate(itemIndex) - 1

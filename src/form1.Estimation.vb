@@ -23,13 +23,7 @@ Partial Public Class form1
         Dim ni As Single
         Dim na As Single
         Dim da As Single
-        Dim du As Single
         Dim dp As Single
-        Dim diff As Single
-        Dim pc As Single
-        Dim k1 As Single
-        Dim k2 As Single
-        Dim logL As Single
         Dim maxD As Single
 
         ' Starting at the prior mean means that with k = 0 the first step is 0, so the result is
@@ -111,13 +105,7 @@ Partial Public Class form1
         Dim ni As Single
         Dim na As Single
         Dim da As Single
-        Dim du As Single
         Dim dp As Single
-        Dim diff As Single
-        Dim pc As Single
-        Dim k1 As Single
-        Dim k2 As Single
-        Dim logL As Single
         Dim maxD As Single
 
         est = pMean 'initial value
@@ -184,13 +172,7 @@ Partial Public Class form1
         Dim ni As Single
         Dim na As Single
         Dim da As Single
-        Dim du As Single
         Dim dp As Single
-        Dim diff As Single
-        Dim pc As Single
-        Dim k1 As Single
-        Dim k2 As Single
-        Dim logL As Single
         Dim maxD As Single
 
         incDec = 0
@@ -257,13 +239,7 @@ Partial Public Class form1
         Dim ni As Single
         Dim na As Single
         Dim da As Single
-        Dim du As Single
         Dim dp As Single
-        Dim diff As Single
-        Dim pc As Single
-        Dim k1 As Single
-        Dim k2 As Single
-        Dim logL As Single
         Dim maxD As Single
         Dim L As Single      'v11.2.0.5
 
@@ -346,13 +322,7 @@ Partial Public Class form1
         Dim ni As Single
         Dim na As Single
         Dim da As Single
-        Dim du As Single
         Dim dp As Single
-        Dim diff As Single
-        Dim pc As Single
-        Dim k1 As Single
-        Dim k2 As Single
-        Dim logL As Single
         Dim maxD As Single
         Dim L As Single      'v11.2.0.5
 
@@ -427,13 +397,7 @@ Partial Public Class form1
         Dim ni As Single
         Dim na As Single
         Dim da As Single
-        Dim du As Single
         Dim dp As Single
-        Dim diff As Single
-        Dim pc As Single
-        Dim k1 As Single
-        Dim k2 As Single
-        Dim logL As Single
         Dim maxD As Single
         Dim L As Single     '11.2.0.5
 
@@ -521,13 +485,7 @@ Partial Public Class form1
         Dim ni As Single
         Dim na As Single
         Dim da As Single
-        Dim du As Single
         Dim dp As Single
-        Dim diff As Single
-        Dim pc As Single
-        Dim k1 As Single
-        Dim k2 As Single
-        Dim logL As Single
         Dim maxD As Single
         Dim L As Single     '11.2.0.5
 
@@ -615,13 +573,7 @@ Partial Public Class form1
         Dim ni As Single
         Dim na As Single
         Dim da As Single
-        Dim du As Single
         Dim dp As Single
-        Dim diff As Single
-        Dim pc As Single
-        Dim k1 As Single
-        Dim k2 As Single
-        Dim logL As Single
         Dim maxD As Single
         Dim L As Single     '11.2.0.5
 
@@ -712,13 +664,7 @@ Partial Public Class form1
         Dim ni As Single
         Dim na As Single
         Dim da As Single
-        Dim du As Single
         Dim dp As Single
-        Dim diff As Single
-        Dim pc As Single
-        Dim k1 As Single
-        Dim k2 As Single
-        Dim logL As Single
         Dim maxD As Single
         Dim L As Single     '11.2.0.5
 

@@ -11,10 +11,6 @@ Imports System.Runtime.InteropServices
 Partial Public Class form1
     Inherits System.Windows.Forms.Form
 
-#Region "MEMBER VARIABLES"
-
-#End Region
-
 #Region "Item Selection Methods"
 
     ''' <summary>

@@ -1,8 +1,6 @@
 Partial Public Class form1
     Inherits System.Windows.Forms.Form
 
-    'Required by the Windows Form Designer
-
     ''' <summary>
     ''' Pools every item's parameters into one mean and sample SD per letter, whatever the response
     ''' model. Items and categories are indexed from 1, so m, nDim and cate(i) must match the filled
