@@ -304,11 +304,10 @@ Public Class Form2
             For i As Integer = 1 To nIntervals
                 Dim tempX2 As Single = tempX
                 tempX = tempX + (uBound - lBound) / nIntervals
-                Dim wPos As Integer = free2Curve(maxYaxis, num(i))
-                Dim wObj As Single = theta2Curve(tempX) - theta2Curve(tempX2)
-                wPos = free2Curve(maxYaxis, 0) - free2Curve(maxYaxis, num(i))
-                Dim ee As New Rectangle(CInt(theta2Curve(tempX)), CInt(free2Curve(maxYaxis, num(i))), CInt(wObj), wPos)
-                square(i) = ee
+                Dim barWidth As Single = theta2Curve(tempX) - theta2Curve(tempX2)
+                Dim barHeight As Integer = free2Curve(maxYaxis, 0) - free2Curve(maxYaxis, num(i))
+                Dim bar As New Rectangle(CInt(theta2Curve(tempX)), CInt(free2Curve(maxYaxis, num(i))), CInt(barWidth), barHeight)
+                square(i) = bar
             Next i
             curveGraph.FillRectangles(Brushes.LightBlue, square)
             curveGraph.DrawRectangles(Pens.Blue, square)
@@ -351,11 +350,10 @@ Public Class Form2
                 Dim tempX2 As Single = tempX
 
                 tempX = tempX + (uBound - lBound) / nIntervals
-                Dim wPos As Integer = free2Curve(maxYaxis, num(i))
                 ' The left edge of bin i plus half a bin width gives the bin's midpoint, paired
                 ' with the running total through that bin.
-                Dim wObj As Single = theta2Curve(tempX) + (theta2Curve(tempX) - theta2Curve(tempX2)) / 2
-                Dim ll As New PointF(wObj, free2Curve(maxYaxis, sumCum(i)))
+                Dim midpointX As Single = theta2Curve(tempX) + (theta2Curve(tempX) - theta2Curve(tempX2)) / 2
+                Dim ll As New PointF(midpointX, free2Curve(maxYaxis, sumCum(i)))
                 point(i - 1) = ll
             Next i
             curveGraph.DrawLines(Pens.Blue, point)

@@ -240,22 +240,22 @@ Partial Public Class Form3
         Return reX
     End Function
     Function theta2CurveV(ByVal theta As Single)
-        Dim reX As Integer = 400 - 400 * (theta - lBound) / (uBound - lBound)
-        reX = resizeH(reX)
-        Return reX
+        Dim reY As Integer = 400 - 400 * (theta - lBound) / (uBound - lBound)
+        reY = resizeH(reY)
+        Return reY
     End Function
 
     Function resizeH(ByVal original As Integer)
         Dim paneH As Integer = PictureBox1.Height
         ' Scales the virtual 0..400 into the drawable band. Example: a height of 300, curveTop 20
         ' and bottomSpace 40 map 200 to 140.
-        Dim reX As Integer = curveTop + original * (paneH - curveTop - bottomSpace) / 400
-        Return reX
+        Dim resized As Integer = curveTop + original * (paneH - curveTop - bottomSpace) / 400
+        Return resized
     End Function
     Function resizeW(ByVal original As Integer)
         Dim paneW As Integer = PictureBox1.Width
-        Dim reX As Integer = curveLeft + original * (paneW - curveLeft - rightSpace) / 600
-        Return reX
+        Dim resized As Integer = curveLeft + original * (paneW - curveLeft - rightSpace) / 600
+        Return resized
     End Function
     Function OptInterval(ByVal max As Single)
         ' The tick step keeps the leading digit of max/10. Example: 370 gives 37 and then 30.
@@ -263,8 +263,8 @@ Partial Public Class Form3
         Dim opt As Integer = max / 10
         If opt < 1 Then opt = 1
         Dim str As String = opt
-        Dim reX As Single = CSng(str.Substring(0, 1)) * (10 ^ (str.Length - 1))
-        Return reX
+        Dim interval As Single = CSng(str.Substring(0, 1)) * (10 ^ (str.Length - 1))
+        Return interval
     End Function
     Function Center(ByVal str)
         Dim e As Integer = str.length

@@ -10,7 +10,6 @@ Partial Public Class form1
     ''' 20 if the step never did.
     ''' </summary>
     Private Function MAP(ByVal itemSet(,,) As Integer, ByVal i As Integer, ByVal k As Integer, ByVal initialTheta As Single)
-        Dim theta As Single()
         Dim kk As Integer = k
         Dim est As Single
         Dim numer As Single
@@ -84,15 +83,13 @@ Partial Public Class form1
 
         ' The result is an array of Singles. The function declares no return type, so callers
         ' receive it as Object.
-        theta = {est, maxIteration}
-        Return theta
+        Return {est, maxIteration}
 
     End Function
     ''' <summary>
     ''' Same as MAP, except the responses are read from itemSet(2, i, j).
     ''' </summary>
     Private Function MAP_EoT(ByVal itemSet(,,) As Integer, ByVal i As Integer, ByVal k As Integer, ByVal initialTheta As Single)
-        Dim theta As Single()
         Dim kk As Integer = k
         Dim est As Single
         Dim numer As Single
@@ -149,8 +146,7 @@ Partial Public Class form1
             End If
         Next i1
 
-        theta = {est, maxIteration}
-        Return theta
+        Return {est, maxIteration}
 
     End Function
 
@@ -159,7 +155,6 @@ Partial Public Class form1
     ''' the default of Single.
     ''' </summary>
     Private Function MLE_IP(ByVal itemSet(,,) As Integer, IP(,) As Integer, ByVal i As Integer, ByVal k As Integer, ByVal initialTheta As Single)
-        Dim theta As Single()
         Dim kk As Integer = k
         Dim est As Single
         Dim numer As Single
@@ -216,8 +211,7 @@ Partial Public Class form1
             End If
         Next i1
 
-        theta = {est, maxIteration}
-        Return theta
+        Return {est, maxIteration}
     End Function
 
     ''' <summary>
@@ -226,7 +220,6 @@ Partial Public Class form1
     ''' 20-round limit.
     ''' </summary>
     Private Function MLE(ByVal itemSet(,,) As Integer, ByVal i As Integer, ByVal k As Integer, ByVal initialTheta As Single)
-        Dim theta As Single()
         Dim kk As Integer = k
         Dim est As Single
         Dim numer As Single
@@ -302,14 +295,12 @@ Partial Public Class form1
             End If
         Next i1
 
-        theta = {est, maxIteration}
-        Return theta
+        Return {est, maxIteration}
     End Function
     ''' <summary>
     ''' Same as MLE, except the responses come from itemSet(2, i, j).
     ''' </summary>
     Private Function MLE_EoT(ByVal itemSet(,,) As Integer, ByVal i As Integer, ByVal k As Integer, ByVal initialTheta As Single)
-        Dim theta As Single()
         Dim kk As Integer = k
         Dim est As Single
         Dim numer As Single
@@ -375,8 +366,7 @@ Partial Public Class form1
             End If
         Next i1
 
-        theta = {est, maxIteration}
-        Return theta
+        Return {est, maxIteration}
     End Function
     ''' <summary>
     ''' MLE with two fence pseudo-items appended after the k real ones, so every pattern has a
@@ -384,7 +374,6 @@ Partial Public Class form1
     ''' is returned if it never converges.
     ''' </summary>
     Private Function MLEF(ByVal itemSet(,,) As Integer, ByVal i As Integer, ByVal k As Integer, ByVal initialTheta As Single)
-        Dim theta As Single()
         Dim kk As Integer = k
         Dim est As Single
         Dim numer As Single
@@ -465,14 +454,12 @@ Partial Public Class form1
             End If
         Next i1
 
-        theta = {est, maxIteration}
-        Return theta
+        Return {est, maxIteration}
     End Function
     ''' <summary>
     ''' Same as MLEF, except the responses come from itemSet(2, i, j).
     ''' </summary>
     Private Function MLEF_EoT(ByVal itemSet(,,) As Integer, ByVal i As Integer, ByVal k As Integer, ByVal initialTheta As Single)
-        Dim theta As Single()
         Dim kk As Integer = k
         Dim est As Single
         Dim numer As Single
@@ -548,8 +535,7 @@ Partial Public Class form1
             End If
         Next i1
 
-        theta = {est, maxIteration}
-        Return theta
+        Return {est, maxIteration}
     End Function
 
     ''' <summary>
@@ -560,7 +546,6 @@ Partial Public Class form1
         '    itemSet = multiple_sita_inte
         ' itemSet(0,i ,j) = item id
         ' itemSet(1,i ,j)= item result
-        Dim theta As Single()
         Dim kk As Integer = k
         Dim est As Single
         Dim numer As Single
@@ -640,8 +625,7 @@ Partial Public Class form1
             End If
         Next i1
 
-        theta = {est, maxIteration}
-        Return theta
+        Return {est, maxIteration}
     End Function
     ''' <summary>
     ''' Adds a single fence only when a pattern needs one: a lower fence scored correct when every
@@ -649,7 +633,6 @@ Partial Public Class form1
     ''' patterns are estimated by plain MLE.
     ''' </summary>
     Private Function MLEIF(ByVal itemSet(,,) As Integer, ByVal i As Integer, ByVal k As Integer, ByVal initialTheta As Single)
-        Dim theta As Single()
         Dim kk As Integer = k
         Dim est As Single
         Dim numer As Single
@@ -749,8 +732,7 @@ Partial Public Class form1
             End If
         Next i1
 
-        theta = {est, maxIteration}
-        Return theta
+        Return {est, maxIteration}
 
     End Function
 #End Region

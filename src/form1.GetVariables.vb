@@ -310,7 +310,7 @@ Partial Public Class form1
             Try
                 ReadInInitialTheta(TextBox49.Text)
 
-                TextBox100.AppendText("[" & CType(DateTime.Now, String) & "] Initial theta value has been loaded from " + TextBox49.Text & ".")
+                TextBox100.AppendText("[" & DateTime.Now & "] Initial theta value has been loaded from " + TextBox49.Text & ".")
 
             Catch ex As Exception
                 FileClose(2)

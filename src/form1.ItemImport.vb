@@ -384,7 +384,6 @@ Partial Public Class form1
     Private Function ComputeTIF_SEE(ByVal itemSet(,,) As Integer, ByVal i As Integer, ByVal k As Integer, ByVal theta As Single)
         Dim TInformation As Single
         Dim see As Single
-        Dim result() As Single
         For h = 1 To k
             'a, b, and c parameter with PARSCALE's format
             'itemSet(0,i,k) - 0 means specific dimension 1.
@@ -400,8 +399,7 @@ Partial Public Class form1
         ' With k < 1 the information stays 0 and the SEE becomes Infinity.
         see = 1 / Math.Sqrt(TInformation)
         ' The result holds two values: index 0 is information and index 1 is SEE.
-        result = {TInformation, see}
-        Return result
+        Return {TInformation, see}
 
     End Function
 

@@ -108,9 +108,7 @@ Partial Public Class form1
         If CheckBox5.Checked Then D = 1.702 Else D = 1
 
 
-        Dim SetSize As Single
-        SetSize = 8.25
-        Me.Font = New System.Drawing.Font(Me.Font.FontFamily, SetSize)
+        Me.Font = New System.Drawing.Font(Me.Font.FontFamily, 8.25F)
 
 
         ToolTip1.SetToolTip(TextBox_n, "Enter between 1 and 1,000,000,000.")
