@@ -12,10 +12,10 @@ Partial Public Class form1
     ''' </summary>
     Sub RedButton()
         Dim d As Single, e As Single, i As Single, j As Single, k As Single, o As Single, p As Single, s As Single, aa As Single
-        Dim cppar As Object
+        Dim parText As Object
         ' Set True right before each beta loop and False after its first draw, so random_beta sees
         ' True exactly once per parameter block.
-        Dim duplicateTD As Boolean
+        Dim firstBetaDraw As Boolean
         Dim il As Integer
         Dim id As Integer
 
@@ -184,15 +184,15 @@ Partial Public Class form1
                     Next
                 End If
                 If Me.ComboBox4.Text.ToLower = "beta" Then
-                    duplicateTD = True
+                    firstBetaDraw = True
                     For m1 = 1 To m
                         cate(m1) = Me.ComboBox1.Text
                         model(m1) = Me.ComboBox3.Text.ToUpper
                         For p1 = 1 To 10
                             ' The beta draw is stretched by 6 and shifted by -3. A draw of 0.25
                             ' becomes -1.5, and a draw inside 0..1 lands inside -3..3.
-                            b(m1, p1) = random_beta(e, k, duplicateTD) * 6 - 3
-                            duplicateTD = False
+                            b(m1, p1) = random_beta(e, k, firstBetaDraw) * 6 - 3
+                            firstBetaDraw = False
                         Next
                     Next
                 End If
@@ -218,13 +218,13 @@ Partial Public Class form1
                     Next
                 End If
                 If Me.ComboBox4.Text.ToLower = "beta" Then
-                    duplicateTD = True
+                    firstBetaDraw = True
                     For m1 = 1 To m
                         cate(m1) = Me.ComboBox1.Text
                         model(m1) = Me.ComboBox3.Text.ToUpper
                         For p1 = 1 To 9
-                            b(m1, p1) = random_beta(e, k, duplicateTD) * 6 - 3
-                            duplicateTD = False
+                            b(m1, p1) = random_beta(e, k, firstBetaDraw) * 6 - 3
+                            firstBetaDraw = False
                         Next
                     Next
                 End If
@@ -326,15 +326,15 @@ Partial Public Class form1
                     Next
                 End If
                 If Me.ComboBox5.Text.ToLower = "beta" Then
-                    duplicateTD = True
+                    firstBetaDraw = True
                     For m1 = 1 To m
                         cate(m1) = Me.ComboBox1.Text
                         model(m1) = Me.ComboBox3.Text.ToUpper
                         For p1 = 1 To 9
                             ' Beta-drawn c is used as returned, without the * 6 - 3 stretch
                             ' applied to b and without the clip at 0.
-                            c(m1, p1) = random_beta(i, o, duplicateTD)
-                            duplicateTD = False
+                            c(m1, p1) = random_beta(i, o, firstBetaDraw)
+                            firstBetaDraw = False
                         Next
                     Next
                 End If
@@ -423,8 +423,8 @@ Partial Public Class form1
                     ' GRM and GPCM print one a followed by category - 1 thresholds. Example:
                     ' category 4 prints b(m1,1..3).
                     For p1 = 1 To category - 1
-                        cppar = Format(b(m1, p1), "#0.000") & CHR(9)
-                        parlines(m1) = parlines(m1) + cppar
+                        parText = Format(b(m1, p1), "#0.000") & CHR(9)
+                        parlines(m1) = parlines(m1) + parText
                     Next
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m)
@@ -439,8 +439,8 @@ Partial Public Class form1
                     itemID(m1) = CStr(m1)
                     parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9)
                     For p1 = 1 To category - 1
-                        cppar = Format(b(m1, p1), "#0.000") & CHR(9)
-                        parlines(m1) = parlines(m1) + cppar
+                        parText = Format(b(m1, p1), "#0.000") & CHR(9)
+                        parlines(m1) = parlines(m1) + parText
                     Next
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m)
@@ -456,8 +456,8 @@ Partial Public Class form1
                     sort(category, "c", m1)
                     parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9) & Format(b(m1, 1), "#0.000") & CHR(9)
                     For p1 = 1 To category - 1
-                        cppar = Format(c(m1, p1), "#0.000") & CHR(9)
-                        parlines(m1) = parlines(m1) + cppar
+                        parText = Format(c(m1, p1), "#0.000") & CHR(9)
+                        parlines(m1) = parlines(m1) + parText
                     Next
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m)
@@ -475,12 +475,12 @@ Partial Public Class form1
                     ' For NRM, category a values are followed by category b values. Example:
                     ' category 3 adds six numbers.
                     For p1 = 1 To category
-                        cppar = Format(a(m1, p1), "#0.000") & CHR(9)
-                        parlines(m1) = parlines(m1) + cppar
+                        parText = Format(a(m1, p1), "#0.000") & CHR(9)
+                        parlines(m1) = parlines(m1) + parText
                     Next
                     For p1 = 1 To category
-                        cppar = Format(b(m1, p1), "#0.000") & CHR(9)
-                        parlines(m1) = parlines(m1) + cppar
+                        parText = Format(b(m1, p1), "#0.000") & CHR(9)
+                        parlines(m1) = parlines(m1) + parText
                     Next
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m)
@@ -511,10 +511,6 @@ Partial Public Class form1
         '//////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////'
         '======================================================================================================================================================================= '
 
-        Dim cpa(m, 10) As Single
-        Dim cpb(m, 10) As Single
-        Dim cpc(m, 10) As Single
-        Dim cpd(m, 2) As Single
         ' Append mode: adds il items after the current m and keeps items 1..m as they are. It
         ' relies on m and the arrays from an earlier build.
         If Me.CheckBox2.Checked = True Then
@@ -561,7 +557,6 @@ Partial Public Class form1
             Dim cppa(m, 10) As Single
             Dim cppb(m, 10) As Single
             Dim cppc(m, 10) As Single
-            Dim cppd(m, 2) As Single
 
             For m1 = 1 To m
                 For p1 = 1 To 10
@@ -687,13 +682,13 @@ Partial Public Class form1
                     Next
                 End If
                 If Me.ComboBox4.Text = "Beta" Then
-                    duplicateTD = True
+                    firstBetaDraw = True
                     For m1 = 1 + m To m + il
                         cate(m1) = Me.ComboBox1.Text
                         model(m1) = Me.ComboBox3.Text
                         For p1 = 1 To 10
-                            b(m1, p1) = random_beta(e, k, duplicateTD) * 6 - 3
-                            duplicateTD = False
+                            b(m1, p1) = random_beta(e, k, firstBetaDraw) * 6 - 3
+                            firstBetaDraw = False
                         Next
                     Next
                 End If
@@ -717,13 +712,13 @@ Partial Public Class form1
                     Next
                 End If
                 If Me.ComboBox4.Text = "Beta" Then
-                    duplicateTD = True
+                    firstBetaDraw = True
                     For m1 = 1 + m To m + il
                         cate(m1) = Me.ComboBox1.Text
                         model(m1) = Me.ComboBox3.Text
                         For p1 = 1 To 9
-                            b(m1, p1) = random_beta(e, k, duplicateTD) * 6 - 3
-                            duplicateTD = False
+                            b(m1, p1) = random_beta(e, k, firstBetaDraw) * 6 - 3
+                            firstBetaDraw = False
                         Next
                     Next
                 End If
@@ -819,13 +814,13 @@ Partial Public Class form1
                     Next
                 End If
                 If Me.ComboBox5.Text = "Beta" Then
-                    duplicateTD = True
+                    firstBetaDraw = True
                     For m1 = 1 + m To m + il
                         cate(m1) = Me.ComboBox1.Text
                         model(m1) = Me.ComboBox3.Text
                         For p1 = 1 To 9
-                            c(m1, p1) = random_beta(i, o, duplicateTD)
-                            duplicateTD = False
+                            c(m1, p1) = random_beta(i, o, firstBetaDraw)
+                            firstBetaDraw = False
                         Next
                     Next
                 End If
@@ -897,8 +892,8 @@ Partial Public Class form1
                     itemID(m1) = CStr(m1)
                     parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9) & Format(a(m1, 1), "#0.000") & CHR(9)
                     For p1 = 1 To category - 1
-                        cppar = Format(b(m1, p1), "#0.000") & CHR(9)
-                        parlines(m1) = parlines(m1) + cppar
+                        parText = Format(b(m1, p1), "#0.000") & CHR(9)
+                        parlines(m1) = parlines(m1) + parText
                     Next
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m + il)
@@ -913,8 +908,8 @@ Partial Public Class form1
                     itemID(m1) = CStr(m1)
                     parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9)
                     For p1 = 1 To category - 1
-                        cppar = Format(b(m1, p1), "#0.000") & CHR(9)
-                        parlines(m1) = parlines(m1) + cppar
+                        parText = Format(b(m1, p1), "#0.000") & CHR(9)
+                        parlines(m1) = parlines(m1) + parText
                     Next
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m + il)
@@ -930,8 +925,8 @@ Partial Public Class form1
                     itemID(m1) = CStr(m1)
                     parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9) & Format(b(m1, 1), "#0.000") & CHR(9)
                     For p1 = 1 To category - 1
-                        cppar = Format(c(m1, p1), "#0.000") & CHR(9)
-                        parlines(m1) = parlines(m1) + cppar
+                        parText = Format(c(m1, p1), "#0.000") & CHR(9)
+                        parlines(m1) = parlines(m1) + parText
                     Next
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m + il)
@@ -945,12 +940,12 @@ Partial Public Class form1
                     itemID(m1) = CStr(m1)
                     parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9)
                     For p1 = 1 To category
-                        cppar = Format(a(m1, p1), "#0.000") & CHR(9)
-                        parlines(m1) = parlines(m1) + cppar
+                        parText = Format(a(m1, p1), "#0.000") & CHR(9)
+                        parlines(m1) = parlines(m1) + parText
                     Next
                     For p1 = 1 To category
-                        cppar = Format(b(m1, p1), "#0.000") & CHR(9)
-                        parlines(m1) = parlines(m1) + cppar
+                        parText = Format(b(m1, p1), "#0.000") & CHR(9)
+                        parlines(m1) = parlines(m1) + parText
                     Next
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m + il)
