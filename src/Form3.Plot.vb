@@ -245,7 +245,7 @@ Partial Public Class Form3
 
                 ' NON curves are read from cate values at equally spaced nodes from -3 to 3. For
                 ' example, cate = 7 gives nodes every 1.0.
-                If form1.model(itemIndex).ToString.ToUpper = "NON" Then
+                If form1.model(itemIndex).ToUpper = "NON" Then
                     Dim step_nonP As Single
                     step_nonP = 6 / (form1.cate(itemIndex) - 1)
                     Dim k As Integer = -1
@@ -514,7 +514,7 @@ Partial Public Class Form3
                             sumT(i0) = sumT(i0) + (form1.c(m, 1) + (1 - form1.c(m, 1)) * (Math.Exp(form1.D * (form1.a(m, 1)) * (q - (form1.b(m, 1)))) / (1 + Math.Exp(form1.D * (form1.a(m, 1)) * (q - (form1.b(m, 1)))))))
                         End If
 
-                        If form1.model(m).ToString.ToUpper = "NON" Then
+                        If form1.model(m).ToUpper = "NON" Then
                             Dim step_nonP As Single
                             step_nonP = 6 / (form1.cate(m) - 1)
                             Dim j As Integer = 0

@@ -178,7 +178,7 @@ Partial Public Class form1
 
                 ' A model other than 1PLM, 2PLM or 3PLM matches none of these tests. The row then
                 ' keeps zero parameters and an empty content entry, with no error.
-                If preModel(i).ToString.ToUpper = "1PLM" Then
+                If preModel(i).ToUpper = "1PLM" Then
                     If wgix Then
                         PreCont(i) = CInt(preparsedline(1))
                         preA(i, 1) = 1
@@ -193,7 +193,7 @@ Partial Public Class form1
                     End If
                 End If
 
-                If preModel(i).ToString.ToUpper = "2PLM" Then
+                If preModel(i).ToUpper = "2PLM" Then
                     If wgix Then
                         PreCont(i) = CInt(preparsedline(1))
                         preA(i, 1) = CSng(preparsedline(4))
@@ -207,7 +207,7 @@ Partial Public Class form1
                     End If
                 End If
 
-                If preModel(i).ToString.ToUpper = "3PLM" Then
+                If preModel(i).ToUpper = "3PLM" Then
                     If wgix Then
                         PreCont(i) = CInt(preparsedline(1))
                         preA(i, 1) = CSng(preparsedline(4))

@@ -165,7 +165,7 @@ Partial Public Class form1
                 End If
                 ' A model other than 1PLM, 2PLM or 3PLM matches none of these blocks and leaves
                 ' cont, a, b and c at their ReDim value of zero.
-                If model(r).ToString.ToUpper = "1PLM" Then
+                If model(r).ToUpper = "1PLM" Then
                     If extendedLayout = True Then
                         cont(r) = CInt(lines(1))
                         a(r, 1) = 1
@@ -179,7 +179,7 @@ Partial Public Class form1
                         c(r, 1) = 0
                     End If
                 End If
-                If model(r).ToString.ToUpper = "2PLM" Then
+                If model(r).ToUpper = "2PLM" Then
                     If extendedLayout = True Then
                         cont(r) = CInt(lines(1))
                         a(r, 1) = CSng(lines(4))
@@ -192,7 +192,7 @@ Partial Public Class form1
                         c(r, 1) = 0
                     End If
                 End If
-                If model(r).ToString.ToUpper = "3PLM" Then
+                If model(r).ToUpper = "3PLM" Then
                     If extendedLayout = True Then
                         cont(r) = CInt(lines(1))
                         a(r, 1) = CSng(lines(4))

@@ -301,7 +301,7 @@ Partial Public Class form1
                 ' Only NRM and NON are matched case-insensitively; the other model names must
                 ' match exactly. NRM categories run 1 to cate(k), so its responses range 1 to
                 ' cate(k) and expb(0) is unused.
-                If model(k).ToString.ToUpper = "NRM" Then
+                If model(k).ToUpper = "NRM" Then
                     'Nominal response model
                     Dim expb(CInt(cate(k))) As Single
                     Dim expSum As Single
@@ -327,7 +327,7 @@ Partial Public Class form1
                     Next z
                 End If
 
-                If model(k).ToString.ToUpper = "NON" Then
+                If model(k).ToUpper = "NON" Then
                     Dim NONval As Single
 
                     'nonparametric response model (NON)

@@ -19,7 +19,7 @@ Partial Public Class form1
         ' The last four characters of the path pick the column layout: a ".wgix" file carries
         ' one extra leading column, so every field index below is shifted by one. A path
         ' shorter than four characters makes Substring throw.
-        Dim sChk As String = wgi.ToLower.Substring(wgi.ToString.Length - 4, 4)
+        Dim sChk As String = wgi.ToLower.Substring(wgi.Length - 4, 4)
         Select Case sChk
             Case "wgix" : key = True
         End Select
@@ -53,7 +53,7 @@ Partial Public Class form1
             ' The parameter layout is chosen by model(i), the already loaded item model, not
             ' by dif_model(i). model must therefore be filled for items 1 to m before this
             ' runs.
-            If model(i).ToString.ToUpper = "1PLM" Then
+            If model(i).ToUpper = "1PLM" Then
                 If key Then
                     dif_a(i, 1) = 1
                     dif_b(i, 1) = MyData(4)
@@ -65,7 +65,7 @@ Partial Public Class form1
                 End If
             End If
 
-            If model(i).ToString.ToUpper = "2PLM" Then
+            If model(i).ToUpper = "2PLM" Then
                 If key Then
                     dif_a(i, 1) = MyData(4)
                     dif_b(i, 1) = MyData(5)
@@ -77,7 +77,7 @@ Partial Public Class form1
                 End If
             End If
 
-            If model(i).ToString.ToUpper = "3PLM" Then
+            If model(i).ToUpper = "3PLM" Then
                 If key Then
                     dif_a(i, 1) = MyData(4)
                     dif_b(i, 1) = MyData(5)
