@@ -25,10 +25,10 @@ Partial Public Class Form3
         If form1.model(itemIndex) = "1PLM" Then
             Dim tempStr As String
             tempStr =
-                form1.itemID(itemIndex) & Chr(9) &
-                form1.model(itemIndex) & Chr(9) &
-                form1.cate(itemIndex) & Chr(9) &
-                Format(form1.b(itemIndex, 1), "#0.000") & Chr(9)
+                form1.itemID(itemIndex) & vbTab &
+                form1.model(itemIndex) & vbTab &
+                form1.cate(itemIndex) & vbTab &
+                Format(form1.b(itemIndex, 1), "#0.000") & vbTab
             ' itemIndex is 1-based, while list positions start at 0, so item 1 is written to
             ' position 0.
             form1.ItemBox.Items(itemIndex - 1) = tempStr
@@ -38,11 +38,11 @@ Partial Public Class Form3
         If form1.model(itemIndex) = "2PLM" Then
             Dim tempStr
             tempStr =
-                form1.itemID(itemIndex) & Chr(9) &
-                form1.model(itemIndex) & Chr(9) &
-                form1.cate(itemIndex) & Chr(9) &
-                Format(form1.a(itemIndex, 1), "#0.000") & Chr(9) &
-                Format(form1.b(itemIndex, 1), "#0.000") & Chr(9)
+                form1.itemID(itemIndex) & vbTab &
+                form1.model(itemIndex) & vbTab &
+                form1.cate(itemIndex) & vbTab &
+                Format(form1.a(itemIndex, 1), "#0.000") & vbTab &
+                Format(form1.b(itemIndex, 1), "#0.000") & vbTab
             form1.ItemBox.Items(itemIndex - 1) = tempStr
         End If
 
@@ -52,13 +52,13 @@ Partial Public Class Form3
             ' Only the 3PLM layout has the cont column, placed between the ID and the model, so
             ' its columns do not line up with the other models.
             tempStr =
-                form1.itemID(itemIndex) & Chr(9) &
-                form1.cont(itemIndex) & Chr(9) &
-                form1.model(itemIndex) & Chr(9) &
-                form1.cate(itemIndex) & Chr(9) &
-                Format(form1.a(itemIndex, 1), "#0.000") & Chr(9) &
-                Format(form1.b(itemIndex, 1), "#0.000") & Chr(9) &
-                Format(form1.c(itemIndex, 1), "#0.000") & Chr(9)
+                form1.itemID(itemIndex) & vbTab &
+                form1.cont(itemIndex) & vbTab &
+                form1.model(itemIndex) & vbTab &
+                form1.cate(itemIndex) & vbTab &
+                Format(form1.a(itemIndex, 1), "#0.000") & vbTab &
+                Format(form1.b(itemIndex, 1), "#0.000") & vbTab &
+                Format(form1.c(itemIndex, 1), "#0.000") & vbTab
             form1.ItemBox.Items(itemIndex - 1) = tempStr
         End If
 
@@ -66,12 +66,12 @@ Partial Public Class Form3
         If form1.model(itemIndex) = "NON" Then
             Dim tempStr
             tempStr =
-                form1.itemID(itemIndex) & Chr(9) &
-                form1.model(itemIndex) & Chr(9) &
-                form1.cate(itemIndex) & Chr(9)
+                form1.itemID(itemIndex) & vbTab &
+                form1.model(itemIndex) & vbTab &
+                form1.cate(itemIndex) & vbTab
             ' One value is written per category, so a cate of "3" gives three values.
             For i = 1 To CInt(form1.cate(itemIndex))
-                tempStr = tempStr + (Format(form1.non(itemIndex, i), "#0.000") & Chr(9))
+                tempStr = tempStr + (Format(form1.non(itemIndex, i), "#0.000") & vbTab)
             Next
             form1.ItemBox.Items(itemIndex - 1) = tempStr
         End If
@@ -80,17 +80,17 @@ Partial Public Class Form3
         If form1.model(itemIndex) = "MC3PLM" Then
             Dim tempStr
             tempStr =
-                form1.itemID(itemIndex) & Chr(9) &
-                form1.model(itemIndex) & Chr(9) &
-                form1.cate(itemIndex) & Chr(9)
+                form1.itemID(itemIndex) & vbTab &
+                form1.model(itemIndex) & vbTab &
+                form1.cate(itemIndex) & vbTab
             ' One a value is written per dimension, then a single b and c, so the number of
             ' columns depends on nDim.
             For i = 1 To form1.nDim
-                tempStr = tempStr + (Format(form1.a(itemIndex, i), "#0.000") & Chr(9))
+                tempStr = tempStr + (Format(form1.a(itemIndex, i), "#0.000") & vbTab)
             Next
             tempStr = tempStr +
-                (Format(form1.b(itemIndex, 1), "#0.000") & Chr(9) &
-                Format(form1.c(itemIndex, 1), "#0.000") & Chr(9))
+                (Format(form1.b(itemIndex, 1), "#0.000") & vbTab &
+                Format(form1.c(itemIndex, 1), "#0.000") & vbTab)
             form1.ItemBox.Items(itemIndex - 1) = tempStr
         End If
 
@@ -98,13 +98,13 @@ Partial Public Class Form3
         If form1.model(itemIndex) = "GRM" Or form1.model(itemIndex) = "GPCM" Then
             Dim tempStr
             tempStr =
-                form1.itemID(itemIndex) & Chr(9) &
-                form1.model(itemIndex) & Chr(9) &
-                form1.cate(itemIndex) & Chr(9) &
-                Format(form1.a(itemIndex, 1), "#0.000") & Chr(9)
+                form1.itemID(itemIndex) & vbTab &
+                form1.model(itemIndex) & vbTab &
+                form1.cate(itemIndex) & vbTab &
+                Format(form1.a(itemIndex, 1), "#0.000") & vbTab
             ' A cate of "4" gives three b thresholds, one fewer than the number of categories.
             For i = 1 To CInt(CDbl(form1.cate(itemIndex)) - 1)
-                tempStr2 = Format(form1.b(itemIndex, i), "#0.000") & Chr(9)
+                tempStr2 = Format(form1.b(itemIndex, i), "#0.000") & vbTab
                 tempStr = tempStr + tempStr2
             Next
             form1.ItemBox.Items(itemIndex - 1) = tempStr
@@ -114,11 +114,11 @@ Partial Public Class Form3
         If form1.model(itemIndex) = "PCM" Then
             Dim tempStr
             tempStr =
-                form1.itemID(itemIndex) & Chr(9) &
-                form1.model(itemIndex) & Chr(9) &
-                form1.cate(itemIndex) & Chr(9)
+                form1.itemID(itemIndex) & vbTab &
+                form1.model(itemIndex) & vbTab &
+                form1.cate(itemIndex) & vbTab
             For i = 1 To CInt(CDbl(form1.cate(itemIndex)) - 1)
-                tempStr2 = Format(form1.b(itemIndex, i), "#0.000") & Chr(9)
+                tempStr2 = Format(form1.b(itemIndex, i), "#0.000") & vbTab
                 tempStr = tempStr + tempStr2
             Next
             form1.ItemBox.Items(itemIndex - 1) = tempStr
@@ -128,13 +128,13 @@ Partial Public Class Form3
         If form1.model(itemIndex) = "RSM" Then
             Dim tempStr
             tempStr =
-                form1.itemID(itemIndex) & Chr(9) &
-                form1.model(itemIndex) & Chr(9) &
-                form1.cate(itemIndex) & Chr(9) &
-                Format(form1.b(itemIndex, 1), "#0.000") & Chr(9)
+                form1.itemID(itemIndex) & vbTab &
+                form1.model(itemIndex) & vbTab &
+                form1.cate(itemIndex) & vbTab &
+                Format(form1.b(itemIndex, 1), "#0.000") & vbTab
             ' A single b comes first, then cate - 1 c values taken from c, not from b.
             For i = 1 To CInt(CDbl(form1.cate(itemIndex)) - 1)
-                tempStr2 = Format(form1.c(itemIndex, i), "#0.000") & Chr(9)
+                tempStr2 = Format(form1.c(itemIndex, i), "#0.000") & vbTab
                 tempStr = tempStr + tempStr2
             Next
             form1.ItemBox.Items(itemIndex - 1) = tempStr
@@ -144,17 +144,17 @@ Partial Public Class Form3
         If form1.model(itemIndex) = "NRM" Then
             Dim tempStr
             tempStr =
-                form1.itemID(itemIndex) & Chr(9) &
-                form1.model(itemIndex) & Chr(9) &
-                form1.cate(itemIndex) & Chr(9)
+                form1.itemID(itemIndex) & vbTab &
+                form1.model(itemIndex) & vbTab &
+                form1.cate(itemIndex) & vbTab
             ' All cate a values are written first, then all cate b values, so a cate of "3" gives
             ' six numbers.
             For i = 1 To CInt(form1.cate(itemIndex))
-                tempStr2 = Format(form1.a(itemIndex, i), "#0.000") & Chr(9)
+                tempStr2 = Format(form1.a(itemIndex, i), "#0.000") & vbTab
                 tempStr = tempStr + tempStr2
             Next
             For i = 1 To CInt(form1.cate(itemIndex))
-                tempStr2 = Format(form1.b(itemIndex, i), "#0.000") & Chr(9)
+                tempStr2 = Format(form1.b(itemIndex, i), "#0.000") & vbTab
                 tempStr = tempStr + tempStr2
             Next
             form1.ItemBox.Items(itemIndex - 1) = tempStr

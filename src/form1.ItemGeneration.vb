@@ -359,7 +359,7 @@ Partial Public Class form1
                     ' "#0.000" gives three decimals with at least one integer digit, for example
                     ' 0.5 gives "0.500" and -1.23456 gives "-1.235". The decimal separator follows
                     ' the current culture.
-                    parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9) & Format(b(m1, 1), "#0.000") & CHR(9)
+                    parlines(m1) = m1 & vbTab & model(m1) & vbTab & cate(m1) & vbTab & Format(b(m1, 1), "#0.000") & vbTab
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m)
                     ' Lets the progress bar and status repaint for each item. The disabled tabs
@@ -372,7 +372,7 @@ Partial Public Class form1
             If Me.ComboBox3.Text.ToUpper = "2PLM" Then
                 For m1 = 1 To m
                     itemID(m1) = CStr(m1)
-                    parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9) & Format(a(m1, 1), "#0.000") & CHR(9) & Format(b(m1, 1), "#0.000") & CHR(9)
+                    parlines(m1) = m1 & vbTab & model(m1) & vbTab & cate(m1) & vbTab & Format(a(m1, 1), "#0.000") & vbTab & Format(b(m1, 1), "#0.000") & vbTab
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m)
                     Application.DoEvents()
@@ -387,7 +387,7 @@ Partial Public Class form1
                     ' number. This shifts every later column by one compared with the other
                     ' models.
                     cont(m1) = CInt(Me.TextBox13.Text)
-                    parlines(m1) = m1 & CHR(9) & cont(m1) & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9) & Format(a(m1, 1), "#0.000") & CHR(9) & Format(b(m1, 1), "#0.000") & CHR(9) & Format(c(m1, 1), "#0.000") & CHR(9)
+                    parlines(m1) = m1 & vbTab & cont(m1) & vbTab & model(m1) & vbTab & cate(m1) & vbTab & Format(a(m1, 1), "#0.000") & vbTab & Format(b(m1, 1), "#0.000") & vbTab & Format(c(m1, 1), "#0.000") & vbTab
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m)
                     Application.DoEvents()
@@ -398,13 +398,13 @@ Partial Public Class form1
             If Me.ComboBox3.Text.ToUpper = "MC3PLM" Then
                 For m1 = 1 To m
                     itemID(m1) = CStr(m1)
-                    parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9)
+                    parlines(m1) = m1 & vbTab & model(m1) & vbTab & cate(m1) & vbTab
                     ' MC3PLM prints one a per dimension. Only slots 1..9 were drawn, so an nDim of
                     ' 10 prints a 0 in the last a column.
                     For p1 = 1 To nDim
-                        parlines(m1) += Format(a(m1, p1), "#0.000") & CHR(9)
+                        parlines(m1) += Format(a(m1, p1), "#0.000") & vbTab
                     Next
-                    parlines(m1) += Format(b(m1, 1), "#0.000") & CHR(9) & Format(c(m1, 1), "#0.000") & CHR(9)
+                    parlines(m1) += Format(b(m1, 1), "#0.000") & vbTab & Format(c(m1, 1), "#0.000") & vbTab
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m)
                     Application.DoEvents()
@@ -419,11 +419,11 @@ Partial Public Class form1
                     ' order it leaves in b(m1, *).
                     sort(category, "b", m1)
                     itemID(m1) = CStr(m1)
-                    parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9) & Format(a(m1, 1), "#0.000") & CHR(9)
+                    parlines(m1) = m1 & vbTab & model(m1) & vbTab & cate(m1) & vbTab & Format(a(m1, 1), "#0.000") & vbTab
                     ' GRM and GPCM print one a followed by category - 1 thresholds. Example:
                     ' category 4 prints b(m1,1..3).
                     For p1 = 1 To category - 1
-                        parText = Format(b(m1, p1), "#0.000") & CHR(9)
+                        parText = Format(b(m1, p1), "#0.000") & vbTab
                         parlines(m1) = parlines(m1) + parText
                     Next
                     ToolStripProgressBar3.Value = m1
@@ -437,9 +437,9 @@ Partial Public Class form1
                 For m1 = 1 To m
                     sort(category, "b", m1)
                     itemID(m1) = CStr(m1)
-                    parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9)
+                    parlines(m1) = m1 & vbTab & model(m1) & vbTab & cate(m1) & vbTab
                     For p1 = 1 To category - 1
-                        parText = Format(b(m1, p1), "#0.000") & CHR(9)
+                        parText = Format(b(m1, p1), "#0.000") & vbTab
                         parlines(m1) = parlines(m1) + parText
                     Next
                     ToolStripProgressBar3.Value = m1
@@ -454,9 +454,9 @@ Partial Public Class form1
                     ' For RSM, b(m1,1) is printed as the item location, followed by category - 1 c
                     ' values as thresholds.
                     sort(category, "c", m1)
-                    parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9) & Format(b(m1, 1), "#0.000") & CHR(9)
+                    parlines(m1) = m1 & vbTab & model(m1) & vbTab & cate(m1) & vbTab & Format(b(m1, 1), "#0.000") & vbTab
                     For p1 = 1 To category - 1
-                        parText = Format(c(m1, p1), "#0.000") & CHR(9)
+                        parText = Format(c(m1, p1), "#0.000") & vbTab
                         parlines(m1) = parlines(m1) + parText
                     Next
                     ToolStripProgressBar3.Value = m1
@@ -471,15 +471,15 @@ Partial Public Class form1
             If Me.ComboBox3.Text.ToUpper = "NRM" Then
                 For m1 = 1 To m
                     itemID(m1) = CStr(m1)
-                    parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9)
+                    parlines(m1) = m1 & vbTab & model(m1) & vbTab & cate(m1) & vbTab
                     ' For NRM, category a values are followed by category b values. Example:
                     ' category 3 adds six numbers.
                     For p1 = 1 To category
-                        parText = Format(a(m1, p1), "#0.000") & CHR(9)
+                        parText = Format(a(m1, p1), "#0.000") & vbTab
                         parlines(m1) = parlines(m1) + parText
                     Next
                     For p1 = 1 To category
-                        parText = Format(b(m1, p1), "#0.000") & CHR(9)
+                        parText = Format(b(m1, p1), "#0.000") & vbTab
                         parlines(m1) = parlines(m1) + parText
                     Next
                     ToolStripProgressBar3.Value = m1
@@ -837,7 +837,7 @@ Partial Public Class form1
             If Me.ComboBox3.Text = "1PLM" Then
                 For m1 = 1 + m To m + il
                     itemID(m1) = CStr(m1)
-                    parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9) & Format(b(m1, 1), "#0.000") & CHR(9)
+                    parlines(m1) = m1 & vbTab & model(m1) & vbTab & cate(m1) & vbTab & Format(b(m1, 1), "#0.000") & vbTab
                     ToolStripProgressBar3.Value = m1
                     ' The progress total is m + il because the loop index starts above m.
                     timing(m1, m + il)
@@ -849,7 +849,7 @@ Partial Public Class form1
             If Me.ComboBox3.Text = "2PLM" Then
                 For m1 = 1 + m To m + il
                     itemID(m1) = CStr(m1)
-                    parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9) & Format(a(m1, 1), "#0.000") & CHR(9) & Format(b(m1, 1), "#0.000") & CHR(9)
+                    parlines(m1) = m1 & vbTab & model(m1) & vbTab & cate(m1) & vbTab & Format(a(m1, 1), "#0.000") & vbTab & Format(b(m1, 1), "#0.000") & vbTab
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m + il)
                     Application.DoEvents()
@@ -863,7 +863,7 @@ Partial Public Class form1
                     ' The content ID is applied to every new item. It was checked before the UI
                     ' was disabled.
                     cont(m1) = CInt(Me.TextBox13.Text)
-                    parlines(m1) = m1 & CHR(9) & cont(m1) & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9) & Format(a(m1, 1), "#0.000") & CHR(9) & Format(b(m1, 1), "#0.000") & CHR(9) & Format(c(m1, 1), "#0.000") & CHR(9)
+                    parlines(m1) = m1 & vbTab & cont(m1) & vbTab & model(m1) & vbTab & cate(m1) & vbTab & Format(a(m1, 1), "#0.000") & vbTab & Format(b(m1, 1), "#0.000") & vbTab & Format(c(m1, 1), "#0.000") & vbTab
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m + il)
                     Application.DoEvents()
@@ -874,11 +874,11 @@ Partial Public Class form1
             If Me.ComboBox3.Text = "MC3PLM" Then
                 For m1 = 1 + m To m + il
                     itemID(m1) = CStr(m1)
-                    parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9)
+                    parlines(m1) = m1 & vbTab & model(m1) & vbTab & cate(m1) & vbTab
                     For p1 = 1 To nDim
-                        parlines(m1) += Format(a(m1, p1), "#0.000") & CHR(9)
+                        parlines(m1) += Format(a(m1, p1), "#0.000") & vbTab
                     Next
-                    parlines(m1) += Format(b(m1, 1), "#0.000") & CHR(9) & Format(c(m1, 1), "#0.000") & CHR(9)
+                    parlines(m1) += Format(b(m1, 1), "#0.000") & vbTab & Format(c(m1, 1), "#0.000") & vbTab
                     ToolStripProgressBar3.Value = m1
                     timing(m1, m + il)
                     Application.DoEvents()
@@ -890,9 +890,9 @@ Partial Public Class form1
                 For m1 = 1 + m To m + il
                     sort(category, "b", m1)
                     itemID(m1) = CStr(m1)
-                    parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9) & Format(a(m1, 1), "#0.000") & CHR(9)
+                    parlines(m1) = m1 & vbTab & model(m1) & vbTab & cate(m1) & vbTab & Format(a(m1, 1), "#0.000") & vbTab
                     For p1 = 1 To category - 1
-                        parText = Format(b(m1, p1), "#0.000") & CHR(9)
+                        parText = Format(b(m1, p1), "#0.000") & vbTab
                         parlines(m1) = parlines(m1) + parText
                     Next
                     ToolStripProgressBar3.Value = m1
@@ -906,9 +906,9 @@ Partial Public Class form1
                 For m1 = 1 + m To m + il
                     sort(category, "b", m1)
                     itemID(m1) = CStr(m1)
-                    parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9)
+                    parlines(m1) = m1 & vbTab & model(m1) & vbTab & cate(m1) & vbTab
                     For p1 = 1 To category - 1
-                        parText = Format(b(m1, p1), "#0.000") & CHR(9)
+                        parText = Format(b(m1, p1), "#0.000") & vbTab
                         parlines(m1) = parlines(m1) + parText
                     Next
                     ToolStripProgressBar3.Value = m1
@@ -923,9 +923,9 @@ Partial Public Class form1
                 For m1 = 1 + m To m + il
                     sort(category, "c", m1)
                     itemID(m1) = CStr(m1)
-                    parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9) & Format(b(m1, 1), "#0.000") & CHR(9)
+                    parlines(m1) = m1 & vbTab & model(m1) & vbTab & cate(m1) & vbTab & Format(b(m1, 1), "#0.000") & vbTab
                     For p1 = 1 To category - 1
-                        parText = Format(c(m1, p1), "#0.000") & CHR(9)
+                        parText = Format(c(m1, p1), "#0.000") & vbTab
                         parlines(m1) = parlines(m1) + parText
                     Next
                     ToolStripProgressBar3.Value = m1
@@ -938,13 +938,13 @@ Partial Public Class form1
             If Me.ComboBox3.Text = "NRM" Then
                 For m1 = 1 + m To m + il
                     itemID(m1) = CStr(m1)
-                    parlines(m1) = m1 & CHR(9) & model(m1) & CHR(9) & cate(m1) & CHR(9)
+                    parlines(m1) = m1 & vbTab & model(m1) & vbTab & cate(m1) & vbTab
                     For p1 = 1 To category
-                        parText = Format(a(m1, p1), "#0.000") & CHR(9)
+                        parText = Format(a(m1, p1), "#0.000") & vbTab
                         parlines(m1) = parlines(m1) + parText
                     Next
                     For p1 = 1 To category
-                        parText = Format(b(m1, p1), "#0.000") & CHR(9)
+                        parText = Format(b(m1, p1), "#0.000") & vbTab
                         parlines(m1) = parlines(m1) + parText
                     Next
                     ToolStripProgressBar3.Value = m1

@@ -235,13 +235,13 @@ Partial Public Class form1
         For r = 1 To m
             ' Each list line is tab-separated: ID, model, categories, a, then b and c for
             ' dichotomous items or b1..b(cate-1) otherwise.
-            parlines(r) = itemID(r) & Chr(9) & model(r) & Chr(9) & cate(r) & Chr(9) & Format(a(r, 1), "0.000") & Chr(9)
+            parlines(r) = itemID(r) & vbTab & model(r) & vbTab & cate(r) & vbTab & Format(a(r, 1), "0.000") & vbTab
             If cate(r) = 2 Then 'for dichotomous items
-                parlines(r) += Format(b(r, 1), "0.000") & Chr(9) & Format(c(r, 1), "0.000") & Chr(9)
+                parlines(r) += Format(b(r, 1), "0.000") & vbTab & Format(c(r, 1), "0.000") & vbTab
             Else
                 Dim z As Integer
                 For z = 1 To cate(r) - 1
-                    parlines(r) += Format(b(r, z), "0.000") & Chr(9)
+                    parlines(r) += Format(b(r, z), "0.000") & vbTab
                 Next
             End If
 
@@ -298,7 +298,7 @@ Partial Public Class form1
 
         PrintLine(44)
 
-        wgline = "ItemNo." + Chr(9) + "p-value" + Chr(9) + "Item*TestCorr."
+        wgline = "ItemNo." + vbTab + "p-value" + vbTab + "Item*TestCorr."
         PrintLine(44, wgline)
         PrintLine(44, "=====================")
         For j = 1 To m
@@ -309,7 +309,7 @@ Partial Public Class form1
             ' SD 0, which prints Infinity or NaN.
             ptbs(j) = (cvx(j) / (n - 1)) / (stdtotal * itemSD(j))
 
-            wgline = CStr(j) + Chr(9) + Format(pValue(j), "0.000") + Chr(9) + Format(ptbs(j), "0.000")
+            wgline = CStr(j) + vbTab + Format(pValue(j), "0.000") + vbTab + Format(ptbs(j), "0.000")
 
             PrintLine(44, wgline)
 

@@ -649,10 +649,10 @@ Partial Public Class form1
                     Dim k_th As Integer
                     For k_th = 1 To itemAdm
                         Dim s As String = ""
-                        If CheckBox3.Checked Then s = CStr(r) & Chr(9)
-                        s = s & CStr(totalTimeSlots) & Chr(9)
-                        s = s & CStr(slotTime) & Chr(9)
-                        s = s & CStr(n_exam - itemAdm + k_th) & Chr(9)
+                        If CheckBox3.Checked Then s = CStr(r) & vbTab
+                        s = s & CStr(totalTimeSlots) & vbTab
+                        s = s & CStr(slotTime) & vbTab
+                        s = s & CStr(n_exam - itemAdm + k_th) & vbTab
 
                         persons.Add(New Person(CStr(n_exam - itemAdm + k_th), ""))
                         With persons(persons.Count - 1)
@@ -666,14 +666,14 @@ Partial Public Class form1
                         persons(persons.Count - 1).thetaEstSEE.Add(se(k_th, terminate(k_th)))
                         persons(persons.Count - 1).trueThetaSEE.Add(trueThetaSEE(k_th, terminate(k_th)))
 
-                        s = s & String.Format("{0,6}", Format(CDbl(ThetaGrid.Rows(n_exam - itemAdm + k_th - 1).Cells(1).Value), "0.000")) & Chr(9)
-                        s = s & CStr(terminate(k_th)) & Chr(9)
+                        s = s & String.Format("{0,6}", Format(CDbl(ThetaGrid.Rows(n_exam - itemAdm + k_th - 1).Cells(1).Value), "0.000")) & vbTab
+                        s = s & CStr(terminate(k_th)) & vbTab
                         If Not RadioButton81.Checked Then
-                            s = s & CStr(pocketItemCount(k_th)) & Chr(9)
-                            s = s & CStr(pocketItemPrev(k_th)) & Chr(9)
+                            s = s & CStr(pocketItemCount(k_th)) & vbTab
+                            s = s & CStr(pocketItemPrev(k_th)) & vbTab
                         End If
-                        s = s & String.Format("{0,6}", Format(theta(k_th, terminate(k_th)), "0.000")) & Chr(9)
-                        s = s & String.Format("{0,6}", Format(se(k_th, terminate(k_th)), "0.000")) & Chr(9)
+                        s = s & String.Format("{0,6}", Format(theta(k_th, terminate(k_th)), "0.000")) & vbTab
+                        s = s & String.Format("{0,6}", Format(se(k_th, terminate(k_th)), "0.000")) & vbTab
 
                         If CheckBox91.Checked Then
                             Dim k_th_resp As Integer
@@ -684,7 +684,7 @@ Partial Public Class form1
                                     s = s & " "
                                 End If
                             Next
-                            s = s & Chr(9)
+                            s = s & vbTab
 
                             Dim k_th_item As Integer
                             For k_th_item = 1 To terminate(k_th)
@@ -726,7 +726,7 @@ Partial Public Class form1
                         If RadioButton2.Checked Then
                             Dim pretestInfo As String
 
-                            pretestInfo = AdministerPreItems(String.Format("{0,6}", Format(ThetaGrid.Rows(n_exam - itemAdm + k_th - 1).Cells(1).Value, ""), "0.000") & Chr(9))
+                            pretestInfo = AdministerPreItems(String.Format("{0,6}", Format(ThetaGrid.Rows(n_exam - itemAdm + k_th - 1).Cells(1).Value, ""), "0.000") & vbTab)
 
                             Dim pretestline As String
                             pretestline = ""
@@ -743,7 +743,7 @@ Partial Public Class form1
                         ''record theta estimate from each test length
 
                         If CheckBox92.Checked Then
-                            s = s & Chr(9)
+                            s = s & vbTab
 
                             Dim k_th_theta As Integer
                             ' Starts at 0 so the initial estimate is included, giving one more
@@ -760,7 +760,7 @@ Partial Public Class form1
                         End If
 
                         If CheckBox93.Checked Then
-                            s = s & Chr(9)
+                            s = s & vbTab
 
                             Dim k_th_se As Integer
                             For k_th_se = 1 To terminate(k_th)
@@ -772,7 +772,7 @@ Partial Public Class form1
                             Next
                             s = s.TrimEnd(Chr(44))
 
-                            s = s & Chr(9)
+                            s = s & vbTab
 
                             Dim k_th_tif As Integer
                             For k_th_tif = 1 To terminate(k_th)
@@ -786,7 +786,7 @@ Partial Public Class form1
                         End If
 
                         If CheckBox95.Checked Then
-                            s = s & Chr(9)
+                            s = s & vbTab
 
                             Dim k_th_sec As Integer
                             For k_th_sec = 1 To terminate(k_th)
@@ -798,7 +798,7 @@ Partial Public Class form1
                             Next
                             s = s.TrimEnd(Chr(44))
 
-                            s = s & Chr(9)
+                            s = s & vbTab
 
                             Dim k_th_sec2 As Integer
                             For k_th_sec2 = 1 To terminate(k_th)
@@ -812,7 +812,7 @@ Partial Public Class form1
                         End If
 
                         If CheckBox97.Checked Then
-                            s = s & Chr(9)
+                            s = s & vbTab
 
                             Dim k_th_minf As Integer
                             For k_th_minf = 1 To terminate(k_th)
@@ -841,9 +841,9 @@ Partial Public Class form1
                     Dim itemExpRateLine As String
                     itemExpRateLine = ""
                     If CheckBox3.Checked Then
-                        itemExpRateLine = r & Chr(9)
+                        itemExpRateLine = r & vbTab
                     End If
-                    itemExpRateLine = itemExpRateLine & itemID(k_th) & Chr(9) & CStr(itu(k_th)) & Chr(9) & CStr(itr(k_th))
+                    itemExpRateLine = itemExpRateLine & itemID(k_th) & vbTab & CStr(itu(k_th)) & vbTab & CStr(itr(k_th))
                     PrintLine(2, itemExpRateLine)
                 Next
             End If
@@ -895,22 +895,22 @@ Partial Public Class form1
                     Dim cmae As Double = DorreNia.CMAE(persons, 0, specMinTheta, specMaxTheta)
                     Dim cSEET As Double = DorreNia.CSEET(persons, 0, specMinTheta, specMaxTheta)
                     Dim cTL As Double = DorreNia.CTestLength(persons, 0, specMinTheta, specMaxTheta)
-                    Theta_temp = Theta_temp & Format((cm + 0.25), "0.0") & Chr(9)
-                    Total_temp = Total_temp & CStr(numCases) & Chr(9)
-                    CBIAS_temp = CBIAS_temp & Format(cbias, "0.000") & Chr(9)
-                    CMAE_temp = CMAE_temp & Format(cmae, "0.000") & Chr(9)
-                    CRMSE_temp = CRMSE_temp & Format(crmse, "0.000") & Chr(9)
-                    CSEE_temp = CSEE_temp & Format(cSEET, "0.000") & Chr(9)
-                    CTL_temp = CTL_temp & Format(cTL, "0") & Chr(9)
+                    Theta_temp = Theta_temp & Format((cm + 0.25), "0.0") & vbTab
+                    Total_temp = Total_temp & CStr(numCases) & vbTab
+                    CBIAS_temp = CBIAS_temp & Format(cbias, "0.000") & vbTab
+                    CMAE_temp = CMAE_temp & Format(cmae, "0.000") & vbTab
+                    CRMSE_temp = CRMSE_temp & Format(crmse, "0.000") & vbTab
+                    CSEE_temp = CSEE_temp & Format(cSEET, "0.000") & vbTab
+                    CTL_temp = CTL_temp & Format(cTL, "0") & vbTab
                     cm += 0.5
                 Loop While cm <= 8.75
-                PrintLine(3, "Theta Area " & Chr(9) & Theta_temp)
-                PrintLine(3, "# of Cases " & Chr(9) & Total_temp)
-                PrintLine(3, "Test Length" & Chr(9) & CTL_temp)
-                PrintLine(3, "CBias      " & Chr(9) & CBIAS_temp)
-                PrintLine(3, "CRMSE      " & Chr(9) & CRMSE_temp)
-                PrintLine(3, "CMAE       " & Chr(9) & CMAE_temp)
-                PrintLine(3, "CSEE(true) " & Chr(9) & CSEE_temp)
+                PrintLine(3, "Theta Area " & vbTab & Theta_temp)
+                PrintLine(3, "# of Cases " & vbTab & Total_temp)
+                PrintLine(3, "Test Length" & vbTab & CTL_temp)
+                PrintLine(3, "CBias      " & vbTab & CBIAS_temp)
+                PrintLine(3, "CRMSE      " & vbTab & CRMSE_temp)
+                PrintLine(3, "CMAE       " & vbTab & CMAE_temp)
+                PrintLine(3, "CSEE(true) " & vbTab & CSEE_temp)
                 FileClose(3)
             End If
 
